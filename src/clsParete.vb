@@ -401,6 +401,56 @@ Public Class clsParete
             ombre = New clsOmbre(clima)
         End If
     End Sub
+    ''' <summary>
+    ''' Copy on the same climate. The layers and the surface conditions are cloned. The surface
+    ''' resistances go before U, whose setter reads Rse, and the values of a wall entered by value
+    ''' come last, so the copy keeps the source's U and results without a calcTot.
+    ''' </summary>
+    Public Function clone() As clsParete
+        Dim retValue As New clsParete(clima)
+        With retValue
+            .indTipo = indTipo
+            .indDB = indDB
+            .indSpess = indSpess
+            .tipoInv = tipoInv
+            .posIso = posIso
+            .spessIso = spessIso
+            .UanteOp = UanteOp
+            .isolante = isolante
+            .descr = descr
+            .descrDett = descrDett
+            .azienda = azienda
+            .tipoDato = tipoDato
+            .bInt = bInt
+            .bChius = bChius
+            .bIrr = bIrr
+            .cat = cat
+            .cod = cod
+            For Each mat As clsMateriale In materiali
+                .materiali.Add(mat.clone)
+            Next
+            For i As Integer = 0 To 8
+                .area(i) = mArea(i)
+            Next
+            .condSup = condSup.clone
+            .mRsi = mRsi
+            .mRse = mRse
+            .mRsiEst = mRsiEst
+            .mRseEst = mRseEst
+            .indPte = mIndPte
+            .indCol = mIndCol
+            .alpha = mAlpha
+            .eps = mEps
+            .U = mU
+            .spess = mSpess
+            .massaSup = massaSup
+            .chiInt = mChiInt
+            .chiEst = mChiEst
+            .Yie = mYie
+            .YieEst = mYieEst
+        End With
+        Return retValue
+    End Function
     Public Property orient() As Integer
         Get
             Return condSup.orient
