@@ -14,6 +14,8 @@ Public Class clsAcu
     Private mDeltaLw As Double
     'Valori Rw per informazioni aggiuntive
     Public RwInt As Double
+    'dato aggiuntivo salvato con la parete (categorie A*)
+    Public datoAdd As Double
     Public bRwInt As Boolean = False
     'massa del materiale in kg/m2
     Private mMassaSup As Double

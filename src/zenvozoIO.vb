@@ -2500,6 +2500,55 @@ Public NotInheritable Class zenvozoIO
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Reads back what salvaFinPann wrote: the pannelli row and the pannMat layers in nr order,
+    ''' with rho and lambda derived from massaSup and res as in apriFinestraMdb. A missing table
+    ''' or row leaves pann as it was.
+    ''' </summary>
+    Private Shared Sub apriFinPann(ByRef cnn As SQLiteConnection, ByRef pann As clsParete, ByVal ID As Integer)
+        Dim cmd As New SQLiteCommand("SELECT * FROM pannelli WHERE IDfin = @IDfin", cnn)
+        Dim rec As SQLiteDataReader
+        cmd.Parameters.AddWithValue("@IDfin", ID)
+        Try
+            rec = cmd.ExecuteReader
+            If rec.HasRows Then
+                rec.Read()
+                With pann
+                    .descr = rec("descr").ToString
+                    .spess = CDbl(rec("spess"))
+                    .massaSup = CDbl(rec("massaSup"))
+                    .U = CDbl(rec("U"))
+                    .area(0) = CDbl(rec("area"))
+                End With
+            End If
+            rec.Close()
+
+            cmd.CommandText = "SELECT * FROM pannMat WHERE IDfin = @IDfin ORDER BY nr"
+            rec = cmd.ExecuteReader
+            Dim mat As clsMateriale
+            Do While rec.Read
+                mat = New clsMateriale
+                mat.cat = rec("cat").ToString
+                mat.descr = rec("descr").ToString
+                mat.spess = CDbl(rec("spess"))
+                mat.rho = CDbl(rec("massaSup")) / CDbl(rec("spess"))
+                If mat.cat = "INA" Then
+                    mat.vent = CByte(rec("vent"))
+                    mat.epsEst = CDbl(rec("epsEst"))
+                    mat.epsInt = CDbl(rec("epsInt"))
+                Else
+                    mat.lambda = CDbl(rec("spess")) / CDbl(rec("res"))
+                End If
+                mat.bUte = CByte(rec("bUte"))
+                pann.materiali.Add(mat)
+            Loop
+            rec.Close()
+        Catch
+
+        End Try
+
+    End Sub
 #End Region
 
 #Region "anagrafica e PROGETTAZIONE"
