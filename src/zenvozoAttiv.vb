@@ -175,6 +175,11 @@ Public NotInheritable Class zenvozoAttiv
             End If
 
         Catch ex As Exception
+            ' A new user database has no licence table yet: create it and read again.
+            If ex.Message Like "*no such table*" Then
+                creaTabTc()
+                Return verificaCod(PW, SN, bTipo)
+            End If
             Try
                 tc.CommandText = "ALTER TABLE tc ADD 'anno' INTEGER DEFAULT (0)"
                 tc.ExecuteNonQuery()
