@@ -1462,6 +1462,9 @@ Public Class clsClima
 
             If indNorma = 0 Then
                 calcIrr()
+            Else
+                ' The hourly year was read before latitude and altitude were set.
+                calcMedie()
             End If
 
             comm = New SQLiteCommand("SELECT * FROM ph ORDER BY ora", conn)
@@ -2029,7 +2032,7 @@ Public Class clsClima
 
         Do While giorniCumulati < Index
             mese = mese + 1
-            giorniCumulati = giorniCumulati + 24 * zenvozoUtil.giorniMese(mese)
+            giorniCumulati = giorniCumulati + zenvozoUtil.giorniMese(mese)
         Loop
 
         If mRisc(mese) = 0 Then

@@ -327,11 +327,11 @@ Partial Public Class clsFinestra
                 End If
                 For j = 2 To trasp.nrVetri
                     If j = trasp.nrVetri Then
-                        If trasp(1).epsEst <= 0.8 Then
+                        If trasp(j).epsEst <= 0.8 Then
                             numVetriTratt += 1
                         End If
                     Else
-                        If trasp(1).epsInt <= 0.8 Or trasp(1).epsEst <= 0.8 Then
+                        If trasp(j).epsInt <= 0.8 Or trasp(j).epsEst <= 0.8 Then
                             numVetriTratt += 1
                         End If
                     End If
