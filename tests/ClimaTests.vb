@@ -1,0 +1,152 @@
+Imports it.zenvozo.base
+Imports Xunit
+
+<Collection("DB")>
+Public Class ClimaTests
+
+    Private Shared Function ClimaZA() As clsClima
+        Dim clima As New clsClima(zenvozoIO.conn)
+        clima.indNorma = 0
+        clima.sigla = "ZA"
+        Return clima
+    End Function
+
+    <Fact>
+    Public Sub ProvinciaNorma0DalDatabase()
+        Dim clima = ClimaZA()
+        Assert.Equal("Provincia A", clima.prov)
+        For m As Integer = 1 To 12
+            Assert.Equal(DatiClima.TeZA(m - 1), clima.Te(m), 9)
+        Next
+        Assert.Equal(2300, clima.GG, 9)
+        Assert.Equal("E", clima.zc)
+        Assert.Equal(44.5, clima.lat, 9)
+    End Sub
+
+    <Fact>
+    Public Sub ComuneEAltitudineCorreggonoGradiGiornoETemperature()
+        Dim clima = ClimaZA()
+        clima.IDcomune = 9001
+        Assert.Equal("Borgo", clima.comune)
+        Assert.Equal(2500, clima.GG, 9)
+        Assert.Equal(2 - 300 / 178, clima.Te(1), 9)
+        Assert.Equal(-5 - 300 / 178, clima.Tprog, 9)
+        ' 1.82 degree-days per metre above the town.
+        clima.alt = 500
+        Assert.Equal(2500 + 182, clima.GG, 9)
+        Assert.Equal(2 - 400 / 178, clima.Te(1), 9)
+        ' The reference province supplies the temperatures for norm 0.
+        clima.siglaRif = "ZB"
+        Assert.Equal(DatiClima.TeZB(6), clima.Te(7), 9)
+    End Sub
+
+    <Fact>
+    Public Sub RisultatiDelClima()
+        Dim clima = ClimaZA()
+        clima.alt = 100
+        Assert.Equal(15, clima.risc(4))
+        Assert.Equal(17, clima.risc(10))
+        Assert.Equal(183, clima.dRisc, 9)
+        ' Heating-season mean 1126/183, design temperature -5.
+        Assert.Equal((20 - 1126 / 183) / 25, clima.FC, 9)
+        Assert.Equal(18 - 51.6 * Math.Exp(-0.6), clima.Tsky(1), 9)
+        ' IrrMese gives orientation i a value of i + 1; the horizontal adds the diffuse column 6.
+        Assert.Equal(8, clima.irr(7, 0), 9)
+        Assert.Equal(2, clima.irr(7, 1), 9)
+        Assert.Equal(5, clima.irr(7, 6), 9)
+        Assert.Equal(2, clima.irrDay(7, 10, 1), 9)
+        ' Hourly irradiance between 44° (10·h) and 46° (20·h).
+        Assert.Equal(12.5 * 13, clima.irrOra(13, 1), 9)
+        Assert.Equal(0, clima.irrOra(13, -1))
+        ' February's value sits at its midpoint, day 14.
+        Assert.Equal(4, clima.TeDay(2, 14), 9)
+        Assert.Equal(2 + 15.5 * 2 / 29.5, clima.TeDay(2, 0), 9)
+        ' With no daily swing, half of the hours fall outside 9 to 20.
+        Assert.Equal(0.5, clima.fshut(1), 9)
+        Dim oreGen, oreApr As Double
+        For b As Integer = 0 To clima.binMax - clima.binMin
+            oreGen += clima.tBinW(1, b)
+            oreApr += clima.tBinH(4, b)
+        Next
+        Assert.Equal(24 * 31, oreGen, 6)
+        Assert.Equal(24 * 15, oreApr, 6)
+    End Sub
+
+    <Fact>
+    Public Sub bRiscContaIGiorniDellAnno()
+        Dim clima = ClimaZA()
+        ' Zone E heats 1 to 15 April and 15 to 31 October.
+        Assert.Equal(1, clima.bRisc(40))
+        Assert.Equal(1, clima.bRisc(100))
+        Assert.Equal(0, clima.bRisc(110))
+        Assert.Equal(0, clima.bRisc(200))
+        Assert.Equal(0, clima.bRisc(285))
+        Assert.Equal(1, clima.bRisc(300))
+    End Sub
+
+    <Fact>
+    Public Sub GradiGiornoContatiDaiDatiOrari()
+        Dim clima As New clsClima(zenvozoIO.conn)
+        clima.sigla = "ZB"
+        clima.indGG = 1
+        ' 20 °C minus each hour from 1 January to 14 April and from 15 October, over 24.
+        Dim gg As Double
+        For m As Integer = 1 To 12
+            Dim giorni As Integer = If(m = 4, 14, If(m = 10, 17, If(m < 4 Or m > 10, zenvozoUtil.giorniMese(m), 0)))
+            gg += giorni * (20 - DatiClima.TeZB(m - 1))
+        Next
+        Assert.Equal(gg, clima.GG, 6)
+    End Sub
+
+    <Fact>
+    Public Sub AnnoOrarioDellaStazioneDaLeMedieMensili()
+        Dim clima As New clsClima(zenvozoIO.conn)
+        clima.sigla = "ZB"
+        For m As Integer = 1 To 12
+            Assert.Equal(DatiClima.TeZB(m - 1), clima.TeRif(m), 9)
+            Assert.Equal(800 + 50 * m, clima.pressRif(m), 9)
+            Assert.Equal(2, clima.vVent(m), 9)
+            Assert.Equal(2.9, clima.irr(m, 0), 9)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub UnaSelezioneDiProvinciaValeQuantoUnaRipetuta()
+        Dim clima As New clsClima(zenvozoIO.conn)
+        clima.sigla = "ZB"
+        Dim te(12), irrSud(12), irrEst(12) As Double
+        For m As Integer = 1 To 12
+            te(m) = clima.Te(m)
+            irrSud(m) = clima.irr(m, 1)
+            irrEst(m) = clima.irr(m, 7)
+        Next
+        Dim tProg As Double = clima.Tprog
+        Assert.True(clima.irr(7, 1) > 0)
+        Assert.Equal(0.4, clima.Te(1), 9)
+        clima.indNorma = 1
+        For m As Integer = 1 To 12
+            Assert.Equal(clima.Te(m), te(m), 9)
+            Assert.Equal(clima.irr(m, 1), irrSud(m), 9)
+            Assert.Equal(clima.irr(m, 7), irrEst(m), 9)
+        Next
+        Assert.Equal(clima.Tprog, tProg, 9)
+    End Sub
+
+    <Fact>
+    Public Sub OmbreDaOrizzonteAggettiEAlette()
+        Dim clima = ClimaZA()
+        Dim ombre As New clsOmbre(clima)
+        ' At 44°30' the horizon factor falls by 0.1125 per step; 15° lies between steps 1 and 2.
+        ombre.ang(0, 1) = 15
+        Assert.Equal(1 - 1.5 * 0.1125, ombre.Fhor(1, 7), 9)
+        Assert.Equal(1 - 1.5 * 0.1125, ombre.FshAnno(1), 9)
+        Assert.Equal(0.85, ombre.FshD(1), 9)
+        ' The overhang at 40° lies two thirds of the way from 30° to 45°: it becomes the smaller one.
+        ombre.ang(1, 1) = 40
+        Assert.Equal(1 - (1 + 2 / 3) * 0.1125, ombre.Fov(1, 7), 9)
+        Assert.Equal(ombre.Fhor(1, 7) * ombre.Fov(1, 7), ombre.Fsh(1, 7), 9)
+        ' A shade with rid 0.3 on the 60 % of the glass that fshwith marks as shaded.
+        ombre.calcFshGl(0.3, 1, 7)
+        Assert.Equal(0.58, ombre.FshGl(1, 7), 9)
+    End Sub
+End Class

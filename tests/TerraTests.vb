@@ -1,0 +1,174 @@
+Imports it.zenvozo.base
+Imports Xunit
+
+Public Class TerraTests
+    ' Floor of 100 m² and 40 m of perimeter on clay (λ 2): B' = 5, dt = 0.3 + 2/0.5 = 4.3.
+    Private Shared ReadOnly UbfPiano As Double = 4 * Math.Log(Math.PI * 5 / 4.3 + 1) / (Math.PI * 5 + 4.3)
+    ' Buried 1.5 m: dt + z/2 = 5.05 is past B', so the linear form; dw = 2/0.5 = 4 is below dt.
+    Private Shared ReadOnly UbfInterrato As Double = 2 / (0.457 * 5 + 4.3 + 0.75)
+    Private Shared ReadOnly UbwInterrato As Double = 4 / (Math.PI * 1.5) * (1 + 0.5 * 4 / 5.5) * Math.Log(1.5 / 4 + 1)
+
+    <Fact>
+    Public Sub PavimentoControterraEVespaio()
+        Dim ct As New clsControTerra
+        ct.tipoTerr = 2
+        ct.area = 100
+        ct.P = 40
+        ct.spess = 0.3
+        ct.Upav = 0.5
+        Assert.Equal(5, ct.B, 12)
+        Assert.Equal(4.3, ct.dt, 12)
+        Assert.Equal(100 * UbfPiano, ct.Ls, 9)
+        Assert.Equal(UbfPiano, ct.U(0), 12)
+        ' Over a ventilated crawl space the floor is in series with the ground, the exposed wall
+        ' h·P·Umuro and the ventilation Hv = 725·4·40·0.003·0.05.
+        ct.bVesp = 1
+        ct.UpavSosp = 1
+        ct.Umuro = 1
+        ct.h = 0.5
+        ct.tipoScherm = 1
+        ct.eps = 0.003
+        ct.vVent = 4
+        Assert.Equal(17.4, ct.Hv, 9)
+        Dim Udi As Double = 100 * UbfPiano + 0.5 * 40 * 1 + 17.4
+        Assert.Equal(100 * Udi / (100 + Udi), ct.Ls, 9)
+        Assert.Equal(ct.Ls / 100, ct.U(1), 12)
+        Dim copia = ct.clone()
+        Assert.Equal(ct.Hv, copia.Hv, 12)
+    End Sub
+
+    <Fact>
+    Public Sub PareteInterrata()
+        Dim ct As New clsControTerra
+        ct.tipoTerr = 2
+        ct.area = 100
+        ct.P = 40
+        ct.spess = 0.3
+        ct.Upav = 0.5
+        ct.Umuro = 0.5
+        ct.z = 1.5
+        Assert.Equal(UbfInterrato, ct.Ubf, 12)
+        Assert.Equal(UbwInterrato, ct.U(1), 12)
+        Assert.Equal(100 * UbfInterrato + 1.5 * 40 * UbwInterrato, ct.Ls, 9)
+    End Sub
+
+    Private Shared Function Terra() As clsTerra
+        Dim t As New clsTerra(Nothing)
+        t.pavimento.area(0) = 100
+        t.pavimento.U = 0.5
+        t.muro.spess = 0.3
+        t.muro.U = 0.5
+        t.tipoTerr = 2
+        t.P = 40
+        t.z = 1.5
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub TerraConParetiPontiERiferimenti()
+        Dim t = Terra()
+        Dim Ls As Double = 100 * UbfInterrato + 1.5 * 40 * UbwInterrato
+        Assert.Equal(Ls, t.Ls, 9)
+        Assert.Equal(UbwInterrato, t(1), 12)
+        t.ponti.Add(New clsGiunto With {.lungh = 10, .psi = 0.1})
+        t.calcHg()
+        Assert.Equal(Ls + 1, t.Hg, 9)
+        zenvozoRif.defUrif("E")
+        t.calcLsRif(0)
+        Assert.Equal(100 * 0.3 + 1.5 * 40 * 0.3, t.HgRif, 9)
+        t.calcLsClass()
+        Assert.Equal(100 * 0.26 + 1.5 * 40 * 0.26, t.HgClass, 9)
+        ' A floor without U is taken at 1/0.21.
+        Dim senzaU As New clsTerra(Nothing)
+        Assert.Equal(1 / 0.21, senzaU.pavimento.U, 9)
+    End Sub
+
+    <Fact>
+    Public Sub CopiaDellaConfigurazione()
+        Dim t = Terra()
+        Dim copia = t.clone()
+        Assert.Equal(t.Ls, copia.Ls, 12)
+        Assert.Equal(t.Hg, copia.Hg, 12)
+        copia.pavimento.U = 0.3
+        copia.calcLs()
+        Assert.NotEqual(t.Ls, copia.Ls)
+        Assert.Equal(0.5, t.pavimento.U)
+        Assert.Equal(100 * UbfInterrato + 1.5 * 40 * UbwInterrato, t.Ls, 9)
+    End Sub
+
+    <Fact>
+    Public Sub CopiaDellaParete()
+        Dim par = Parete(Nothing)
+        par.calcF()
+        par(2) = 7
+        par.indPte = 4
+        par.indCol = 1
+        par.bSupE = 2
+        Dim copia = par.clone()
+        Assert.Equal(par.U, copia.U, 12)
+        Assert.Equal(par.Yie, copia.Yie, 12)
+        Assert.Equal(par.massaSup, copia.massaSup, 12)
+        Assert.Equal(7, copia(2))
+        Assert.Equal(2, copia.bSupE)
+        Assert.Equal(0.3, copia.alpha)
+        Assert.Equal(1.1, copia.fPte, 12)
+        ' The copy's layers are its own.
+        copia.materiali(1).spess = 0.2
+        copia.calcTot()
+        Assert.Equal(0.08, par.materiali(1).spess)
+        Assert.NotEqual(par.U, copia.U)
+        Assert.Equal(copia.U, copia.condSup.controTerra.Umuro, 12)
+        Assert.Equal(par.U, par.condSup.controTerra.Umuro, 12)
+    End Sub
+End Class
+
+Public Class AcuTests
+    <Fact>
+    Public Sub IndiciAcustici()
+        Dim acu As New clsAcu
+        acu.massaSup = 400
+        acu.formRw = 1
+        acu.formLnw = 1
+        acu.tipoMass = 2
+        acu.rigDin = 10
+        ' Mass law for concrete, impact level and the floating floor's improvement.
+        Assert.Equal(20 * Math.Log10(400), acu.Rw, 9)
+        Assert.Equal(164 - 35 * Math.Log10(400), acu.Lnw, 9)
+        Assert.Equal(-3 + 40 * Math.Log10(500 / (160 * Math.Sqrt(10 / 400))), acu.DeltaLw, 9)
+        ' Lining of 20 kg/m² on a resilient layer: resonance 160·√(10·(1/20 + 1/400)) ≈ 116 Hz.
+        acu.calcDeltaRw(20, 52, 1)
+        Assert.Equal(32 - 26, acu.DeltaRw, 9)
+        ' Type 11 interpolates between the bands.
+        acu.calcDeltaRw(20, 52, 11)
+        Dim fr0 As Double = 160 * Math.Sqrt(10 * (1 / 20 + 1 / 400))
+        Assert.Equal(6 - 2 * (fr0 - 100) / 25, acu.DeltaRw, 9)
+        ' A high Rw gives a negative improvement below 200 Hz, taken as 0.
+        acu.calcDeltaRw(20, 70, 11)
+        Assert.Equal(0, acu.DeltaRw)
+        ' Other types take the resonance from the air layer spessD, and none without it.
+        acu.calcDeltaRw(20, 52, 3)
+        Assert.Equal(0, acu.DeltaRw)
+        acu.spessD(0) = 0.01
+        acu.calcDeltaRw(10, 52, 2)
+        Assert.Equal(28 - 26, acu.DeltaRw, 9)
+    End Sub
+
+    <Fact>
+    Public Sub RwDaRiferimentoETerminiDiAdattamento()
+        Dim acu As New clsAcu
+        acu.Kra = 2
+        acu.Bra = 1
+        acu.RwRif = 50
+        Assert.Equal(50, acu.Rw)
+        acu.Bp = 1
+        Assert.Equal(47, acu.Rw)
+        ' formRw 0 keeps it through mass changes; a formula with no mass gives 0.
+        acu.massaSup = 100
+        Assert.Equal(47, acu.Rw)
+        acu.formRw = 14
+        acu.spessD(1) = 0.1
+        Assert.Equal(20 * Math.Log10(100 * 0.1) - 10, acu.Rw, 9)
+        acu.massaSup = 0
+        Assert.Equal(0, acu.Rw)
+    End Sub
+End Class
