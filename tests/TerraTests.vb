@@ -8,14 +8,19 @@ Public Class TerraTests
     Private Shared ReadOnly UbfInterrato As Double = 2 / (0.457 * 5 + 4.3 + 0.75)
     Private Shared ReadOnly UbwInterrato As Double = 4 / (Math.PI * 1.5) * (1 + 0.5 * 4 / 5.5) * Math.Log(1.5 / 4 + 1)
 
-    <Fact>
-    Public Sub PavimentoControterraEVespaio()
+    Private Shared Function Pavimento() As clsControTerra
         Dim ct As New clsControTerra
         ct.tipoTerr = 2
         ct.area = 100
         ct.P = 40
         ct.spess = 0.3
         ct.Upav = 0.5
+        Return ct
+    End Function
+
+    <Fact>
+    Public Sub PavimentoControterraEVespaio()
+        Dim ct = Pavimento()
         Assert.Equal(5, ct.B, 12)
         Assert.Equal(4.3, ct.dt, 12)
         Assert.Equal(100 * UbfPiano, ct.Ls, 9)
@@ -39,12 +44,7 @@ Public Class TerraTests
 
     <Fact>
     Public Sub PareteInterrata()
-        Dim ct As New clsControTerra
-        ct.tipoTerr = 2
-        ct.area = 100
-        ct.P = 40
-        ct.spess = 0.3
-        ct.Upav = 0.5
+        Dim ct = Pavimento()
         ct.Umuro = 0.5
         ct.z = 1.5
         Assert.Equal(UbfInterrato, ct.Ubf, 12)
