@@ -1339,7 +1339,7 @@ Public NotInheritable Class zenvozoIO
     End Sub
 
     ''' <summary>
-    ''' Runs on connUte; cnn is not used. Any error is ignored.
+    ''' Runs on cnn. Any error is ignored.
     ''' </summary>
     Public Shared Sub creaTabCondInt(ByRef cnn As SQLiteConnection)
         Dim strSql As String = "CREATE TABLE condint ("
@@ -1358,7 +1358,7 @@ Public NotInheritable Class zenvozoIO
         strSql = strSql & "tipoAmbNrisc TINYINT DEFAULT (0),"
         strSql = strSql & "btr DOUBLE DEFAULT (1))"
 
-        Dim cmd As New SQLiteCommand(strSql, connUte)
+        Dim cmd As New SQLiteCommand(strSql, cnn)
 
         Try
             cmd.ExecuteNonQuery()

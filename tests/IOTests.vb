@@ -196,10 +196,10 @@ Public Class IOTests
 
     <Fact>
     Public Sub CreaLeTabelleDelProgetto()
-        Dim cnn = zenvozoIO.connUte
-        For Each t In {"anagr", "prog", "condint", "vetri", "sdvar"}
-            Sql(cnn, "DROP TABLE IF EXISTS " & t)
-        Next
+        ' A project file of its own: each table is made on the connection given.
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".db")
+        Dim cnn As New SQLiteConnection("Data Source=" & file)
+        cnn.Open()
         zenvozoIO.creaTabAnagr(cnn)
         zenvozoIO.creaTabProg(cnn)
         zenvozoIO.creaTabCondInt(cnn)
@@ -218,6 +218,9 @@ Public Class IOTests
         Assert.ThrowsAny(Of Exception)(Sub() zenvozoIO.creaTabProg(cnn))
         zenvozoIO.creaTabVetri(cnn)
         Assert.Equal(1L, Valore(cnn, "SELECT count(*) FROM vetri"))
+        cnn.Close()
+        SQLiteConnection.ClearAllPools()
+        IO.File.Delete(file)
     End Sub
 End Class
 

@@ -84,6 +84,10 @@ Public Class MaterialeDBTests
             Dim altro As New clsMateriale With {.cat = "ISO", .ID = 9001}
             altro.caricaCp()
             Assert.Equal(0, altro.dimVett)
+            ' A user material reads the user database, which holds no curve for it.
+            Dim ute As New clsMateriale With {.cat = "PCM", .ID = 9001, .bUte = 1}
+            ute.caricaCp()
+            Assert.Equal(0, ute.dimVett)
         Finally
             Sql(zenvozoIO.conn, "DELETE FROM Cp WHERE IDcurva = 9001")
         End Try
