@@ -23,7 +23,7 @@ Partial Public Class clsFinestra
         trasp.area = areaVetro
         pann.area(0) = areaPann
         telaio.area = mArea - areaVetro - areaPann
-        mFf = telaio.area / mArea
+        mFf = 1 - areaVetro / mArea
         ' The joint lengths are the perimeters that calcU multiplies by psi.
         giuntoTrasp.lungh = If(mBopa < 2, mNrAnte * 2 * (mLg + mHg), 0)
         giuntoPann.lungh = If(mBopa > 0, mNrAnte * 2 * (mLg + mHg2), 0)

@@ -113,8 +113,8 @@ Public Class clsScherm
     End Property
     ''' <summary>
     ''' tipo codes here run 0..3, while calcRid reads the same field as 1..4. An unlisted bTrasm
-    ''' leaves tau and rho untouched, and an unlisted tipo sets tau only. The fields are written
-    ''' directly, so alpha is not recomputed.
+    ''' leaves tau and rho untouched, and an unlisted tipo sets tau only. alpha is kept at
+    ''' 1 - tau - rho, as the tau and rho setters do.
     ''' </summary>
     Private Sub calcFattori()
         Select Case Me.mBtrasm
@@ -156,6 +156,7 @@ Public Class clsScherm
                 End Select
 
         End Select
+        Me.mAlpha = 1 - Me.mTau - Me.mRho
 
     End Sub
 

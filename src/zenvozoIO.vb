@@ -2314,6 +2314,10 @@ Public NotInheritable Class zenvozoIO
             .oscur.tipoTapp = CByte(rec("tipoTapp"))
             .oscur.perm = CByte(rec("perm"))
             .oscur.DeltaR = CDbl(rec("deltaR"))
+            ' tipo and bTrasm recompute tau and rho in tipoCalc 2, so the stored ones come after.
+            .scherm.tipo = CByte(rec("tipoTenda"))
+            .scherm.bTrasm = CByte(rec("trasm"))
+            .scherm.bEsterna = CByte(rec("bEsterna"))
             Try
                 .scherm.tipoCalc = CByte(rec("tipoCalcScherm"))
                 .scherm.tau = CDbl(rec("tau"))
@@ -2322,9 +2326,6 @@ Public NotInheritable Class zenvozoIO
 
             End Try
 
-            .scherm.tipo = CByte(rec("tipoTenda"))
-            .scherm.bTrasm = CByte(rec("trasm"))
-            .scherm.bEsterna = CByte(rec("bEsterna"))
             .scherm.rid = CDbl(rec("rid"))
 
         End With

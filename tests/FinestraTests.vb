@@ -96,6 +96,11 @@ Public Class FinestraTests
         Assert.Equal(0.18, fin.pann.area(0), 9)
         Assert.Equal(1.8 - 1.125 - 0.18, fin.telaio.area, 9)
         Assert.Equal(2 * 2 * (0.45 + 0.2), fin.giuntoPann.lungh, 9)
+        ' Ff is the share that isn't glass, so the solar gains count the glass alone.
+        Assert.Equal(1.125, (1 - fin.Ff) * fin.area, 9)
+        fin.trasp.g = 0.6
+        fin.nr(1) = 1
+        Assert.Equal(0.6 * 1.125, fin.AsolEst(1), 9)
         ' A window entered by its area keeps it while Lw or Hw is 0.
         Dim perArea As New clsFinestra(Nothing)
         perArea.area = 2
@@ -164,8 +169,9 @@ Public Class FinestraTests
         fin.scherm.tipo = 0
         fin.scherm.bTrasm = 2
         fin.calcGglsh()
+        Assert.Equal(0.2, fin.scherm.alpha, 9)
         Dim Ul As Double = 1 / (1 / 1.1 + 1 / 5 + 1 / 10)
-        Assert.Equal(0.2 * 0.6 + fin.scherm.alpha * Ul / 10 + 0.2 * 0.4 * Ul / 5, fin.gGlSh, 9)
+        Assert.Equal(0.2 * 0.6 + 0.2 * Ul / 10 + 0.2 * 0.4 * Ul / 5, fin.gGlSh, 9)
         Assert.Equal(fin.gGlSh / 0.6, fin.scherm.rid, 9)
         ' tipoCalc 0 means no shading.
         fin.scherm.tipoCalc = 0
@@ -212,5 +218,34 @@ Public Class FinestraDBTests
         Assert.Equal(0.58 * 0.6 * 0.8 * 2, fin.Asol(1, 7), 9)
         Assert.Equal(0.6 * 0.8 * 2, fin.AsolRif(1, 7), 9)
         Assert.Equal(0.3 * 0.6 * 0.8 * 2, fin.AsolEst(1), 9)
+    End Sub
+
+    <Fact>
+    Public Sub PortaCiecaConTendaSalvataERiletta()
+        Dim fin As New clsFinestra(New clsClima(zenvozoIO.conn))
+        fin.descr = "Porta cieca"
+        fin.trasp.g = 0.6
+        fin.nr(1) = 1
+        fin.tipo = 1
+        fin.bOpa = 2
+        fin.Lw = 1
+        fin.Hw = 2.2
+        fin.Lg = 0.8
+        fin.Hg2 = 1.9
+        ' No glass, so no solar gain.
+        Assert.Equal(0, fin.Asol(1, 7), 9)
+        ' tipo and bTrasm set the shade's optics, then tau and rho set by hand.
+        fin.scherm.tipoCalc = 2
+        fin.scherm.bEsterna = 1
+        fin.scherm.tipo = 1
+        fin.scherm.bTrasm = 2
+        fin.scherm.tau = 0.15
+        fin.scherm.rho = 0.55
+        zenvozoIO.salvaFinestra(zenvozoIO.connUte, fin, 901)
+        Dim letta As New clsFinestra(New clsClima(zenvozoIO.conn))
+        zenvozoIO.apriFinestra(letta, 901, zenvozoIO.connUte)
+        Assert.Equal(0, letta.trasp.area, 9)
+        Assert.Equal(0.15, letta.scherm.tau, 9)
+        Assert.Equal(0.55, letta.scherm.rho, 9)
     End Sub
 End Class
