@@ -49,8 +49,8 @@ Public Class clsCondSup
     Private mUp As Double
     ''' <summary>
     ''' Each assignment goes through a setter, so the copy recalculates repeatedly. It shares the
-    ''' same clima object, while controTerra is cloned. btr and tipoAmbNrisc are not among the
-    ''' values copied.
+    ''' same clima object, while controTerra is cloned. btr comes after tipoAmbNrisc, whose setter
+    ''' overwrites it.
     ''' </summary>
     Public Function clone() As clsCondSup
         Dim out As New clsCondSup(clima)
@@ -69,6 +69,8 @@ Public Class clsCondSup
             .bSupE = mBsupE
             .orient = mOrient
             .Up = mUp
+            .tipoAmbNrisc = mTipoAmbNrisc
+            .btr = mBtr
             .controTerra = controTerra.clone
         End With
         Return out

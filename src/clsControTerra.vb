@@ -51,6 +51,9 @@ Public Class clsControTerra
             .tipoScherm = mTipoScherm
             .fw = mFw
             .eps = mEps
+            .bVesp = mBvesp
+            .Umuro = mUmuro
+            .UpavSosp = mUpavSosp
             .vVent = mVvent
         End With
     End Function
@@ -223,11 +226,11 @@ Public Class clsControTerra
         End Get
     End Property
     Private Sub calcLs()
-        ' With Upav zero, 0.21 is used as the divisor instead. Example: spess 0.3, lambda 2 and
-        ' Upav 0.5 give dt = 0.3 + 4 = 4.3.
+        ' With Upav zero, bare ground, R = 1/Upav is Rsi + Rse = 0.21. Example: spess 0.3, lambda
+        ' 2 and Upav 0.5 give dt = 0.3 + 4 = 4.3.
         If mUpav = 0 Then
             'soletta a terra
-            mDt = mSpess + mLambda / 0.21000000000000002
+            mDt = mSpess + mLambda * 0.21000000000000002
         Else
             mDt = mSpess + mLambda / mUpav
         End If

@@ -199,7 +199,8 @@ Public Class clsMateriale
     'funzione che esegue un clone della classe clsMateriale
 
     Public Function clone() As clsMateriale
-        ' cat is set first because the spess, eps and vent setters branch on it. spess comes
+        ' cat is set first because the spess, eps and vent setters branch on it, and orient
+        ' follows so that they take the copied one. spess comes
         ' before lambda, rho, C and mu so those setters see the copied thickness. The setters
         ' rebuild the matrices. The PCM curves are not copied, so caricaCp must run on the
         ' clone.
@@ -207,6 +208,7 @@ Public Class clsMateriale
 
         With retValue
             .cat = cat
+            .orient = mOrient
             .descr = descr
             .descrMulti = descrMulti
             .spess = mSpess
@@ -224,6 +226,7 @@ Public Class clsMateriale
             .rigDin2 = mRigDin2
             .tipoIso = tipoIso
             .ID = ID
+            .convLambda = convLambda.clone
             ' A mu of −1 goes with an sd table. The arrays are copied element by element so
             ' the clone does not share them.
             If (mMu = -1 AndAlso Not ur Is Nothing) Then

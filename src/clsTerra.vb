@@ -24,6 +24,10 @@ Public Class clsTerra
             .pavimento = pavimento.clone
             .muro = muro.clone
             .pavSosp = pavSosp.clone
+            .ambConf = ambConf
+            For Each ponte As clsGiunto In ponti
+                .ponti.Add(ponte.clone)
+            Next
             .P = mP
             .z = mZ
             .h = mH
@@ -34,6 +38,7 @@ Public Class clsTerra
             .tipoScherm = mTipoScherm
             .fw = mFw
             .eps = mEps
+            .vVent = mVvent
         End With
 
         clone = newClsTerra

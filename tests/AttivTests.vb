@@ -83,6 +83,11 @@ Public Class ProgettoTests
 End Class
 
 Public Class NodoTests
+    ' A layer's copy reads the conductivity tables, so the databases are open, as in the host.
+    Public Sub New()
+        ApriDB()
+    End Sub
+
     <Fact>
     Public Sub GrigliaCheTieneLeCelle()
         Dim nodo As New clsNodo

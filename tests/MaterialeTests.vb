@@ -2,6 +2,10 @@ Imports it.zenvozo.base
 Imports Xunit
 
 Public Class MaterialeTests
+    ' A layer's copy reads the conductivity tables, so the databases are open, as in the host.
+    Public Sub New()
+        ApriDB()
+    End Sub
 
     <Fact>
     Public Sub ProprietaDelloStratoEClone()
@@ -15,8 +19,10 @@ Public Class MaterialeTests
         Assert.Equal(Math.Cos(P) * Math.Cosh(P), mat.matr.Z11.Re, 9)
         Assert.Equal(Math.Sin(P) * Math.Sinh(P), mat.matr.Z22.Im, 9)
         Assert.Equal(-0.2 * (Math.Cosh(P) * Math.Sin(P) + Math.Sinh(P) * Math.Cos(P)) / (2 * P * 0.9), mat.matr.Z12.Re, 9)
+        mat.convLambda.lambdaD = 0.7
         Dim copia = mat.clone()
         Assert.Equal(mat.matr.Z12.Im, copia.matr.Z12.Im, 12)
+        Assert.Equal(0.7, copia.convLambda.lambdaD)
         copia.spess = 0.3
         Assert.Equal(0.2, mat.spess)
         Assert.Equal(0.3 / 0.9, copia.Res, 12)
@@ -38,6 +44,9 @@ Public Class MaterialeTests
         ' Its matrix is a pure resistance.
         Assert.Equal(-aria.Res, aria.matr.Z12.Re, 12)
         Assert.Equal(0, aria.matr.Z21.Im)
+        ' A copy keeps the direction of the heat flow.
+        aria.orient = 0
+        Assert.Equal(aria.Res, aria.clone().Res, 12)
     End Sub
 
     <Fact>

@@ -2,6 +2,11 @@ Imports it.zenvozo.base
 Imports Xunit
 
 Public Class TerraTests
+    ' A layer's copy reads the conductivity tables, so the databases are open, as in the host.
+    Public Sub New()
+        ApriDB()
+    End Sub
+
     ' Floor of 100 m² and 40 m of perimeter on clay (λ 2): B' = 5, dt = 0.3 + 2/0.5 = 4.3.
     Private Shared ReadOnly UbfPiano As Double = 4 * Math.Log(Math.PI * 5 / 4.3 + 1) / (Math.PI * 5 + 4.3)
     ' Buried 1.5 m: dt + z/2 = 5.05 is past B', so the linear form; dw = 2/0.5 = 4 is below dt.
@@ -96,10 +101,63 @@ Public Class TerraTests
         Assert.Equal(100 * UbfInterrato + 1.5 * 40 * UbwInterrato, t.Ls, 9)
     End Sub
 
+    Private Shared Function Vespaio(ByVal Upav As Double) As clsControTerra
+        Dim ct As New clsControTerra
+        With ct
+            .bVesp = 1
+            .h = 0.6
+            .tipoTerr = 2
+            .area = 60
+            .P = 32
+            .spess = 0.3
+            .Upav = Upav
+            .UpavSosp = 0.6
+            .Umuro = 1.2
+            .z = 0.3
+            .tipoScherm = 2
+            .eps = 0.002
+            .vVent = 3.5
+        End With
+        Return ct
+    End Function
+
+    <Fact>
+    Public Sub VespaioSuTerrenoNudoESolaioSospeso()
+        ' Bare ground (Upav 0) has R = Rsi + Rse = 0.21 in place of 1/Upav.
+        Dim ct = Vespaio(0)
+        Assert.Equal(Vespaio(1 / 0.21).Ls, ct.Ls, 9)
+        Assert.Equal(ct.Ls, ct.clone().Ls, 12)
+        ' The same crawl space as a suspended floor, with one bridge, and its copy.
+        Dim t As New clsTerra(Nothing)
+        t.ambConf = 1
+        t.pavimento.area(0) = 60
+        t.pavSosp.area(0) = 60
+        t.pavSosp.U = 0.6
+        t.muro.U = 1.2
+        t.muro.spess = 0.3
+        t.h = 0.6
+        t.tipoScherm = 2
+        t.tipoTerr = 2
+        t.P = 32
+        t.z = 0.3
+        t.eps = 0.002
+        t.ponti.Add(New clsGiunto With {.lungh = 10, .psi = 0.2})
+        t.vVent = 3.5
+        Assert.Equal(ct.Ls, t.Ls, 9)
+        Assert.Equal(26.41, t.Ls, 2)
+        Assert.Equal(t.Ls + 2, t.Hg, 9)
+        Dim copia = t.clone()
+        Assert.Equal(t.Ls, copia.Ls, 12)
+        Assert.Equal(t.Hg, copia.Hg, 12)
+    End Sub
+
     <Fact>
     Public Sub CopiaDellaParete()
         Dim par = Parete(Nothing)
         par.calcF()
+        ' Next to an unheated space, with btr set by hand after the space's type.
+        par.condSup.tipoAmbNrisc = 3
+        par.condSup.btr = 0.65
         par(2) = 7
         par.indPte = 4
         par.indCol = 1
@@ -110,6 +168,8 @@ Public Class TerraTests
         Assert.Equal(par.massaSup, copia.massaSup, 12)
         Assert.Equal(7, copia(2))
         Assert.Equal(2, copia.bSupE)
+        Assert.Equal(3, copia.condSup.tipoAmbNrisc)
+        Assert.Equal(0.65, copia.condSup.btr)
         Assert.Equal(0.3, copia.alpha)
         Assert.Equal(1.1, copia.fPte, 12)
         ' The copy's layers are its own.
