@@ -232,16 +232,16 @@ Public Class clsParete
                         mResEst += mat.resEst
                     Case 1
                         ' A True result means the interpolated value needed the retry that keeps
-                        ' the outer resistance. This layer then becomes the cut point and its
-                        ' value replaces the running total.
+                        ' the outer resistance. This layer then becomes the cut point, and the
+                        ' totals restart from Rsi and its value, the resistance from outside to it.
                         If calcIntDebVent(RsiInt, RseInt, mat) Then mBvent = i
                         If mBvent = i Then
-                            mRes = mat.resDebVent
-                            mResEst = mat.resDebVent
+                            mRes = mRsi + mat.resDebVent
+                            mResEst = mRsiEst + mat.resDebVentEst
                         Else
                             If mBvent < i Then
                                 mRes += (mat.resDebVent - mat.Res)
-                                mResEst += (mat.resDebVentEst - mat.resEst)
+                                mResEst += mat.resDebVentEst
                             End If
                         End If
                     ' A strongly ventilated layer drops everything on its outer side. Resistance
@@ -296,18 +296,19 @@ Public Class clsParete
     ''' with weight w = (1500 - areaVent)/1000 on the closed value and 1 - w on the open one. The
     ''' first form also removes (1 - w) of the resistance on the outer side, resS. Example: areaVent
     ''' 1000 gives w 0.5; with resS 0.5 and table values 0.18 and 0.1 that is -0.25 + 0.09 + 0.05 =
-    ''' -0.11. That is negative, so the retry keeps the whole of resS: 0.25 + 0.09 + 0.05 = 0.39.
+    ''' -0.11. That is negative, so the retry keeps w of resS, with the same table values: 0.25 +
+    ''' 0.09 + 0.05 = 0.39.
     ''' Only the first retry sets the return value.
     ''' </summary>
     Private Function calcIntDebVent(ByVal resS As Double, ByVal resSest As Double, ByRef mat As clsMateriale) As Boolean
         Dim bloc As Boolean = False
         Dim [or] As Integer
         Dim res, resA, resB As Double
-        res = mat.resInterc(10, condSup.orient, 0)
+        resA = mat.resInterc(10, condSup.orient, 0)
         resB = mat.resInterc(10, condSup.orient, 2)
-        res = resS * ((1500 - mat.areaVent) / 1000 - 1) + res * (1500 - mat.areaVent) / 1000 + resB * (mat.areaVent - 500) / 1000
+        res = resS * ((1500 - mat.areaVent) / 1000 - 1) + resA * (1500 - mat.areaVent) / 1000 + resB * (mat.areaVent - 500) / 1000
         If res < 0 Then
-            res = resS * (1500 - mat.areaVent) / 1000 + res * (1500 - mat.areaVent) / 1000 + resB * (mat.areaVent - 500) / 1000
+            res = resS * (1500 - mat.areaVent) / 1000 + resA * (1500 - mat.areaVent) / 1000 + resB * (mat.areaVent - 500) / 1000
             bloc = True
         End If
         mat.resDebVent = res

@@ -45,6 +45,36 @@ Public Class PareteTests
         Assert.Equal(1 / (0.13 + 0.03 + aria.Res + 2.5 + 0.04), par.U, 9)
     End Sub
 
+    Private Shared Function ParetePocoVentilata(ByVal esterno As clsMateriale, ByVal areaVent As Double) As clsParete
+        Dim par As New clsParete(Nothing)
+        Dim aria As New clsMateriale With {.cat = "INA", .areaVent = areaVent, .vent = 1}
+        aria.spess = 0.04
+        par.materiali.Add(esterno)
+        par.materiali.Add(aria)
+        par.materiali.Add(Strato("ISO", "Isolante", 0.08, 0.035, 30, 1450))
+        par.materiali.Add(Strato("INT", "Intonaco", 0.015, 0.7, 1400, 1000))
+        par.calcTot()
+        Return par
+    End Function
+
+    <Fact>
+    Public Sub StratoDebolmenteVentilato()
+        ' Behind a thick leaf the first form is negative: the retry makes the air layer the cut,
+        ' and the total is the same as the first form's, with w = (1500 − 1400)/1000.
+        Dim par = ParetePocoVentilata(Strato("MUR", "Muratura", 0.12, 0.3, 1800, 840), 1400)
+        Dim aria = par.materiali(1)
+        Assert.Equal(2, par.bVent)
+        Dim w As Double = 0.1
+        Assert.Equal(1 / (0.13 + w * (0.04 + 0.4 + aria.resInterc(10, 1, 0)) + (1 - w) * aria.resInterc(10, 1, 2) + 0.08 / 0.035 + 0.015 / 0.7), par.U, 9)
+        Assert.Equal(0.3808, par.U, 4)
+        Assert.Equal(1 / (0.074 + w * (0.125 + 0.4 + aria.resInterc(27, 1, 0)) + (1 - w) * aria.resInterc(27, 1, 2) + 0.08 / 0.035 + 0.015 / 0.7), par.Uest, 9)
+        ' Behind thin cladding there is no cut; the summer total adds the layer's summer value.
+        par = ParetePocoVentilata(Strato("RIV", "Rivestimento", 0.02, 0.5, 1800, 840), 1000)
+        Assert.Equal(0, par.bVent)
+        Assert.Equal(0.3789, par.U, 4)
+        Assert.Equal(0.3837, par.Uest, 4)
+    End Sub
+
     <Fact>
     Public Sub ControterraRiceveUeSpessore()
         Dim par = Parete(Nothing)
