@@ -874,9 +874,9 @@ Public Class clsClima
         End Get
         Set(ByVal vNewValue As Byte)
             mIndGG = vNewValue
-            ' Recomputes degree-days and the heating period only; temperatures and bins stay until
-            ' calcT runs again.
+            ' Recomputes degree-days and the heating period, then the temperatures and bins.
             calcGG()
+            calcT()
         End Set
     End Property
 
@@ -1000,6 +1000,12 @@ Public Class clsClima
             mLatGr = RS("latGr")
             mLatMin = RS("latPr")
             calcLat()
+            ' The monthly irradiance follows the town's latitude, as in the sigla setter.
+            If indNorma = 0 Then
+                calcIrr()
+            Else
+                calcMedie()
+            End If
 
             mLongGr = RS("longGr")
             mLongMin = RS("longPr")
@@ -1488,8 +1494,13 @@ Public Class clsClima
 
             RS.Close()
 
-            ' calcTora runs last because it needs mPh.
-            calcTora()
+            ' calcTora runs last because it needs mPh; in norm 0 calcT runs it, with the pressures
+            ' set above (in norm 1 calcMedie ran calcT).
+            If indNorma = 0 Then
+                calcT()
+            Else
+                calcTora()
+            End If
         End Set
     End Property
 

@@ -85,10 +85,36 @@ Public Class ClimaTests
     End Sub
 
     <Fact>
+    Public Sub PrimaSelezioneInNorma0ValeQuantoUnaRipetuta()
+        Dim clima = ClimaZA()
+        Dim tMax As Double = clima.Tmax
+        Dim fc As Double = clima.FC
+        Dim tSky As Double = clima.Tsky(1)
+        Dim tProg As Double = clima.Tprog
+        clima.indNorma = 0
+        Assert.Equal(clima.Tmax, tMax, 9)
+        Assert.Equal(clima.FC, fc, 9)
+        Assert.Equal(clima.Tsky(1), tSky, 9)
+        Assert.Equal(clima.Tprog, tProg, 9)
+    End Sub
+
+    <Fact>
     Public Sub GradiGiornoContatiDaiDatiOrari()
         Dim clima As New clsClima(zenvozoIO.conn)
         clima.sigla = "ZB"
+        ' The town's tabulated 3050 degree-days are zone F; counted, they fall in zone E.
+        clima.IDcomune = 9002
+        Assert.Equal("F", clima.zc)
         clima.indGG = 1
+        Assert.Equal("E", clima.zc)
+        ' The bins follow the new heating period.
+        For m As Integer = 1 To 12
+            Dim ore As Double = 0
+            For b As Integer = 0 To clima.binMax - clima.binMin
+                ore += clima.tBinH(m, b)
+            Next
+            Assert.Equal(24 * clima.risc(m), ore, 6)
+        Next
         ' 20 °C minus each hour from 1 January to 14 April and from 15 October, over 24.
         Dim gg As Double
         For m As Integer = 1 To 12
@@ -130,6 +156,18 @@ Public Class ClimaTests
             Assert.Equal(clima.irr(m, 7), irrEst(m), 9)
         Next
         Assert.Equal(clima.Tprog, tProg, 9)
+    End Sub
+
+    <Fact>
+    Public Sub IrradianzaMensileDelComune()
+        Dim clima As New clsClima(zenvozoIO.conn)
+        clima.sigla = "ZB"
+        clima.IDcomune = 9002
+        Dim irrSud As Double = clima.irr(7, 1)
+        Dim irrEst As Double = clima.irr(1, 3)
+        clima.indNorma = 1
+        Assert.Equal(clima.irr(7, 1), irrSud, 9)
+        Assert.Equal(clima.irr(1, 3), irrEst, 9)
     End Sub
 
     <Fact>
