@@ -298,7 +298,7 @@ Public Class clsParete
     ''' 1000 gives w 0.5; with resS 0.5 and table values 0.18 and 0.1 that is -0.25 + 0.09 + 0.05 =
     ''' -0.11. That is negative, so the retry keeps w of resS, with the same table values: 0.25 +
     ''' 0.09 + 0.05 = 0.39.
-    ''' Only the first retry sets the return value.
+    ''' The summer value takes the form that the winter value took, which the return value gives.
     ''' </summary>
     Private Function calcIntDebVent(ByVal resS As Double, ByVal resSest As Double, ByRef mat As clsMateriale) As Boolean
         Dim bloc As Boolean = False
@@ -319,7 +319,7 @@ Public Class clsParete
         resA = mat.resInterc(27, [or], 0)
         resB = mat.resInterc(27, [or], 2)
         res = resSest * ((1500 - mat.areaVent) / 1000 - 1) + resA * (1500 - mat.areaVent) / 1000 + resB * (mat.areaVent - 500) / 1000
-        If res < 0 Then
+        If bloc Then
             res = resSest * (1500 - mat.areaVent) / 1000 + resA * (1500 - mat.areaVent) / 1000 + resB * (mat.areaVent - 500) / 1000
         End If
         mat.resDebVentEst = res

@@ -76,6 +76,20 @@ Public Class PareteTests
     End Sub
 
     <Fact>
+    Public Sub EstateSegueLaFormaDellInverno()
+        ' With no cut, the summer value is the first form even when it is negative.
+        Dim par = ParetePocoVentilata(Strato("RIV", "Rivestimento", 0.02, 0.5, 1800, 840), 1400)
+        Assert.Equal(0, par.bVent)
+        Assert.Equal(0.3959, par.Uest, 4)
+        ' At the winter cut, the summer value is the retry, the resistance from outside to the layer.
+        par = ParetePocoVentilata(Strato("RIV", "Rivestimento", 0.02, 0.2, 1800, 840), 1400)
+        par.bSupE = 2
+        par.orient = 0
+        Assert.Equal(2, par.bVent)
+        Assert.Equal(0.3776, par.Uest, 4)
+    End Sub
+
+    <Fact>
     Public Sub ControterraRiceveUeSpessore()
         Dim par = Parete(Nothing)
         par.bSupE = 2
