@@ -1086,8 +1086,8 @@ Public Class clsClima
         RS.Read()
 
         ' For norm 1 the reference province supplies altitude, lapse rate, design temperatures and
-        ' hourly records. For norm 0 it only supplies the second latitude point and its
-        ' irradiation for calcIrr.
+        ' hourly records. For norm 0 it supplies the second latitude point, its monthly
+        ' temperatures and pressures and its irradiation for calcIrr, then calcT corrects them.
         If mIndNorma = 1 Then
 
             'calcola la quota dell aeroporto meteorologico
@@ -1142,6 +1142,7 @@ Public Class clsClima
             Next
 
             calcIrr()
+            calcT()
 
 
         End If

@@ -35,9 +35,9 @@ Public Class ClimaTests
         clima.alt = 500
         Assert.Equal(2500 + 182, clima.GG, 9)
         Assert.Equal(2 - 400 / 178, clima.Te(1), 9)
-        ' The reference province supplies the temperatures for norm 0.
+        ' The reference province supplies the temperatures for norm 0, corrected for the altitude.
         clima.siglaRif = "ZB"
-        Assert.Equal(DatiClima.TeZB(6), clima.Te(7), 9)
+        Assert.Equal(DatiClima.TeZB(6) - 400 / 178, clima.Te(7), 9)
     End Sub
 
     <Fact>
@@ -96,6 +96,22 @@ Public Class ClimaTests
         Assert.Equal(clima.FC, fc, 9)
         Assert.Equal(clima.Tsky(1), tSky, 9)
         Assert.Equal(clima.Tprog, tProg, 9)
+    End Sub
+
+    <Fact>
+    Public Sub RiferimentoInNorma0ValeQuantoUnaQuotaRipetuta()
+        Dim clima = ClimaZA()
+        clima.IDcomune = 9001
+        clima.siglaRif = "ZB"
+        Dim te As Double = clima.Te(1)
+        Dim tme As Double = clima.Tme
+        Dim fc As Double = clima.FC
+        Dim tSky As Double = clima.Tsky(1)
+        clima.alt = clima.alt
+        Assert.Equal(clima.Te(1), te, 9)
+        Assert.Equal(clima.Tme, tme, 9)
+        Assert.Equal(clima.FC, fc, 9)
+        Assert.Equal(clima.Tsky(1), tSky, 9)
     End Sub
 
     <Fact>
