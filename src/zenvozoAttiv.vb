@@ -292,7 +292,7 @@ Public NotInheritable Class zenvozoAttiv
         outStr(1) = ""
         Try
 
-            URIagg = "http://www.associazione.example/docs/software/versioni.txt"
+            URIagg = "https://www.associazione.example/docs/software/versioni.txt"
             WebReq = WebRequest.Create(URIagg)
             WebRsp = WebReq.GetResponse()
             If WebRsp.ContentLength > 0 Then
@@ -368,6 +368,7 @@ Public NotInheritable Class zenvozoAttiv
             WebRsp.Close()
         Catch
             outStr(0) = ""
+            If WebRsp IsNot Nothing Then WebRsp.Close()
         End Try
         Return outStr
     End Function

@@ -27,7 +27,7 @@ End Class
 
 Public Class AggiornamentoTests
     ''' <summary>
-    ''' Answers the version server's address with a file of the test's own, without the network.
+    ''' Answers the version server's https address with a file of the test's own, without the network.
     ''' </summary>
     Private Class DaFile
         Implements IWebRequestCreate
@@ -41,7 +41,7 @@ Public Class AggiornamentoTests
     End Class
 
     Shared Sub New()
-        WebRequest.RegisterPrefix("http://www.associazione.example/", New DaFile)
+        WebRequest.RegisterPrefix("https://www.associazione.example/", New DaFile)
     End Sub
 
     <Fact>
