@@ -557,8 +557,13 @@ Public Class clsAcu
                     mRw = mc1 * Math.Log10(mMassaSup * mSpessD) + mc0
                 End If
             Case 18, 19
-                ' spessE is added to Rw as it stands, not through a logarithm.
-                mRw = mc1 * Math.Log10(mMassaSup) + 10 * Math.Log10(mSpessD) + mSpessE + mc0
+                ' spessE is added to Rw as it stands, not through a logarithm. A thickness of 0
+                ' is reported as Rw 0, as in type 14.
+                If mSpessD = 0 Then
+                    mRw = 0
+                Else
+                    mRw = mc1 * Math.Log10(mMassaSup) + 10 * Math.Log10(mSpessD) + mSpessE + mc0
+                End If
             Case Else
                 ' Mass law Rw = c1*log10(m) + c0. Example: formRw 1 and massaSup 400 give
                 ' 20*2.602, about 52.0.

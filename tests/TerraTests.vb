@@ -230,5 +230,10 @@ Public Class AcuTests
         Assert.Equal(20 * Math.Log10(100 * 0.1) - 10, acu.Rw, 9)
         acu.massaSup = 0
         Assert.Equal(0, acu.Rw)
+        ' Types 18 and 19 with a mass but no thickness yet give 0 as well.
+        Dim gas As New clsAcu
+        gas.formRw = 18
+        gas.massaSup = 100
+        Assert.Equal(0, gas.Rw)
     End Sub
 End Class
