@@ -20,6 +20,7 @@ Public Class clsConvLambda
     Private mURprog As Double
     Private mURrif As Double
     Private mWrif As Double
+    Private mFt1, mFt2 As Double
 
     ''' <summary>
     ''' Order matters. lambdaD goes first because setting tipo reads the database and picks fT
@@ -142,6 +143,8 @@ Public Class clsConvLambda
         dbComm = New SQLiteCommand("SELECT * FROM ft WHERE IDmat=@IDmat ORDER BY ID", conn)
         dbComm.Parameters.AddWithValue("@IDmat", mTipo)
         dbReader = dbComm.ExecuteReader()
+        ' A type without moisture data leaves none of the previous type's.
+        mTipoUmid = 0 : mW50 = 0 : mW80 = 0 : mW100 = 0 : mURrif = 0 : mWrif = 0 : mFw = 0
 
         Do While dbReader.Read
             count = count + 1
@@ -159,10 +162,13 @@ Public Class clsConvLambda
                 mFw = dbReader.Item("fw")
             End If
         Loop
+        dbReader.Close()
 
         ' Type 13 uses two fT values from the first two rows: one up to 20 °C and one above.
-        ' fT itself is not changed here.
+        ' fT itself is not changed here; lambdaProg keeps the two for the setters.
         If (mTipo = 13) Then
+            mFt1 = mFtt(1)
+            mFt2 = mFtt(2)
             mLambdaP = lambdaProg(mTprog, mURprog, 1, mFtt(1), mFtt(2))
         Else
             If (count = 1) Then
@@ -225,6 +231,8 @@ Public Class clsConvLambda
         Dim smTprogg As Double
 
         mTref = 10
+        ' Type 13 keeps its two slopes whichever setter recomputes it.
+        If (mTipo = 13 And tipoCalc = 0) Then Return lambdaProg(Tp, URp, 1, mFt1, mFt2)
 
         If (tipoCalc = 1) Then
             ' Chains the two slopes so the curve is continuous at 20 °C: ft1 from 10 to 20,

@@ -122,8 +122,16 @@ Public Class MaterialeDBTests
             Assert.Equal(0.002, cl.fT, 12)
             Dim copia = cl.clone()
             Assert.Equal(cl.lambdaP, copia.lambdaP, 12)
+            ' Type 13 has two slopes, up to 20 °C and above, and no moisture data: the previous
+            ' type's moisture factor goes, and the setters keep both slopes.
+            Sql(zenvozoIO.conn, "INSERT INTO ft VALUES (1, 13, 0.03, 0.003, 0, 0, 0, 0, 0), (2, 13, 0.05, 0.005, 0, 0, 0, 0, 0)")
+            cl.lambdaD = 0.04
+            cl.tipo = 13
+            Assert.Equal(0, cl.tipoUmid)
+            cl.Tprog = 30
+            Assert.Equal(0.04 * Math.Exp(0.003 * 10) * Math.Exp(0.005 * 10), cl.lambdaP, 12)
         Finally
-            Sql(zenvozoIO.conn, "DELETE FROM ft WHERE IDmat = 9001")
+            Sql(zenvozoIO.conn, "DELETE FROM ft WHERE IDmat IN (9001, 13)")
         End Try
     End Sub
 End Class
