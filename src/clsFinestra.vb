@@ -155,13 +155,12 @@ Partial Public Class clsFinestra
 
 
                     Case 2
-                        Uout = 3
+                        Uout = 3 'differenza con tipo 0
                         If trasp.U = 0 Then
                             Ul = Uout
                         Else
                             Ul = 1 / (1 / trasp.U + 1 / Uout)
                         End If
-                        Ul = 1 / (1 / trasp.U + 1 / Uout) 'differenza con tipo 0
                         mGglSh = trasp.g * scherm.tau + trasp.g * (scherm.alpha + (1 - trasp.g) * scherm.rho) * Ul / Uout
 
                 End Select
@@ -207,6 +206,7 @@ Partial Public Class clsFinestra
                 Next
             End While
         End If
+        readData.Close()
     End Sub
     ''' <summary>
     ''' Uses the month-7 factors. For example, rid 1, g 0.6, Fw 0.9, Ff 0.2, area 2 and 3 windows

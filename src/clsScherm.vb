@@ -40,8 +40,9 @@ Public Class clsScherm
         End Get
     End Property
     ''' <summary>
-    ''' tipoCalc is copied first so the following setters recompute in the right mode. tau, rho and
-    ''' rid come last so the source values override the recomputed ones.
+    ''' tipoCalc is copied first so the following setters recompute in the right mode, and again
+    ''' after them, since the tipo setter turns 0 into 1. tau, rho and rid come last so the source
+    ''' values override the recomputed ones.
     ''' </summary>
     Public Function clone() As clsScherm
         Dim res As New clsScherm
@@ -50,9 +51,11 @@ Public Class clsScherm
             .tipo = Me.mTipo
             .bTrasm = Me.mBtrasm
             .bEsterna = Me.mBesterna
+            .tipoCalc = Me.mTipoCalc
             .tau = Me.mTau
             .rho = Me.mRho
             .rid = Me.mRid
+            .ridRif = Me.mRidRif
         End With
         clone = res
     End Function

@@ -35,8 +35,10 @@ Public Class clsTelaio
         Dim res As clsTelaio
         res = New clsTelaio
         With res
+            .descr = Me.descr
             .indMat = Me.mIndMat
             .tipoMat = Me.mTipoMat
+            .tipoDato = Me.mTipoDato
             .spess = Me.mSpess
             .area = Me.mArea
             .Afe = Me.mAfe
@@ -87,14 +89,17 @@ Public Class clsTelaio
             Return Me.mSpess
         End Get
         Set(ByVal Value As Double)
-            ' Only indMat 4, 5 and 7 recompute U when the thickness changes.
+            ' Only indMat 4, 5 and 7 recompute U when the thickness changes, from the fits of
+            ' tipoDato 2; tabulated values don't depend on it.
             Me.mSpess = Value
-            Select Case Me.mIndMat
-                Case 4, 5
-                    Call calcUleg()
-                Case 7
-                    Call calcUmet()
-            End Select
+            If Me.mTipoDato = 2 Then
+                Select Case Me.mIndMat
+                    Case 4, 5
+                        Call calcUleg()
+                    Case 7
+                        Call calcUmet()
+                End Select
+            End If
         End Set
     End Property
 
@@ -126,10 +131,10 @@ Public Class clsTelaio
             Return Me.mAfe
         End Get
         Set(ByVal Value As Double)
-            ' Each of the four area setters recomputes U with the metal formula, whatever indMat
-            ' is.
+            ' Each of the four area setters recomputes U from the frame's own data source, which
+            ' for metal with tipoDato 2 is the formula that uses these areas.
             Me.mAfe = Value
-            Me.calcUmet()
+            Me.calcU()
         End Set
     End Property
 
@@ -139,7 +144,7 @@ Public Class clsTelaio
         End Get
         Set(ByVal Value As Double)
             Me.mAfi = Value
-            Call Me.calcUmet()
+            Call Me.calcU()
         End Set
     End Property
 
@@ -149,7 +154,7 @@ Public Class clsTelaio
         End Get
         Set(ByVal Value As Double)
             Me.mAfde = Value
-            Me.calcUmet()
+            Me.calcU()
         End Set
     End Property
 
@@ -159,7 +164,7 @@ Public Class clsTelaio
         End Get
         Set(ByVal Value As Double)
             Me.mAfdi = Value
-            Me.calcUmet()
+            Me.calcU()
         End Set
     End Property
 

@@ -55,6 +55,11 @@ Public Class FinestraTests
         tel.tipoMat = 2
         Assert.Equal(1.8, tel.U)
         Assert.Equal("Legno tenero", tel.nome)
+        ' Tabulated values don't follow the thickness or the areas.
+        tel.spess = 0.07
+        Assert.Equal(1.8, tel.U)
+        tel.Afe = 1
+        Assert.Equal(1.8, tel.U)
         ' Metal with a 20 mm thermal break: the quadratic fit of the table (0.191 m²K/W) in series
         ' with the surface resistances.
         tel.tipoDato = 2
@@ -66,8 +71,13 @@ Public Class FinestraTests
         tel.area = 1
         tel.Afdi = 2
         Assert.Equal(1 / (0.13 / 2 + Ut + 0.04), tel.U, 9)
+        tel.descr = "Alluminio"
         Dim copia = tel.clone()
         Assert.Equal(tel.U, copia.U)
+        ' The copy keeps the fits and the description.
+        copia.Afdi = 2
+        Assert.Equal(tel.U, copia.U, 9)
+        Assert.Equal("Alluminio", copia.descr)
     End Sub
 
     <Fact>
@@ -173,11 +183,23 @@ Public Class FinestraTests
         Dim Ul As Double = 1 / (1 / 1.1 + 1 / 5 + 1 / 10)
         Assert.Equal(0.2 * 0.6 + 0.2 * Ul / 10 + 0.2 * 0.4 * Ul / 5, fin.gGlSh, 9)
         Assert.Equal(fin.gGlSh / 0.6, fin.scherm.rid, 9)
+        ' Integrated in the glazing, with no glazing U: the surface term alone, Ul = 3.
+        fin.scherm.bEsterna = 2
+        fin.trasp.U = 0
+        fin.calcGglsh()
+        Assert.Equal(0.6 * 0.2 + 0.6 * (0.2 + 0.4 * 0.6), fin.gGlSh, 9)
         ' tipoCalc 0 means no shading.
         fin.scherm.tipoCalc = 0
         fin.calcGglsh()
         Assert.Equal(0.6, fin.gGlSh)
         Assert.Equal(1, fin.scherm.rid)
+        ' A copy keeps the method chosen after the type, and the reference reduction.
+        fin.scherm.tipo = 1
+        fin.scherm.tipoCalc = 0
+        fin.scherm.ridRif = 0.5
+        Dim copia = fin.scherm.clone()
+        Assert.Equal(0, copia.tipoCalc)
+        Assert.Equal(0.5, copia.ridRif)
     End Sub
 End Class
 
