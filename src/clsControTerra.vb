@@ -144,6 +144,7 @@ Public Class clsControTerra
                 Case 2
                     mFw = 0.1#
             End Select
+            Me.calcHV()
         End Set
     End Property
     Public Property lambda() As Double
@@ -175,6 +176,7 @@ Public Class clsControTerra
         End Get
         Set(ByVal Value As Double)
             mH = Value
+            Me.calcLs()
         End Set
     End Property
     Public Property z() As Double

@@ -82,6 +82,7 @@ Public Class clsTerra
                 Case 1 : mFw = 0.05
                 Case 2 : mFw = 0.1
             End Select
+            calcHV()
         End Set
     End Property
     Property lambda As Double
@@ -113,6 +114,7 @@ Public Class clsTerra
         End Get
         Set(ByVal value As Double)
             mH = value
+            calcLs()
         End Set
     End Property
     Property z As Double

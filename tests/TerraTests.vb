@@ -43,6 +43,12 @@ Public Class TerraTests
         Dim Udi As Double = 100 * UbfPiano + 0.5 * 40 * 1 + 17.4
         Assert.Equal(100 * Udi / (100 + Udi), ct.Ls, 9)
         Assert.Equal(ct.Ls / 100, ct.U(1), 12)
+        ' The screen type and the exposed height count at once when set last.
+        ct.tipoScherm = 2
+        Assert.Equal(34.8, ct.Hv, 9)
+        ct.h = 1
+        Udi = 100 * UbfPiano + 1 * 40 * 1 + 34.8
+        Assert.Equal(100 * Udi / (100 + Udi), ct.Ls, 9)
         Dim copia = ct.clone()
         Assert.Equal(ct.Hv, copia.Hv, 12)
     End Sub
@@ -149,6 +155,11 @@ Public Class TerraTests
         Dim copia = t.clone()
         Assert.Equal(t.Ls, copia.Ls, 12)
         Assert.Equal(t.Hg, copia.Hg, 12)
+        ' The screen type and the height count at once when set last, as in a new copy.
+        t.tipoScherm = 1
+        t.h = 1
+        Assert.Equal(t.clone().Ls, t.Ls, 9)
+        Assert.NotEqual(copia.Ls, t.Ls)
     End Sub
 
     <Fact>
