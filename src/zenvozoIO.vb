@@ -399,16 +399,15 @@ Public NotInheritable Class zenvozoIO
 
         End Try
 
-        ' These two UPDATEs reset the fields on every row. Call this only when the columns were
-        ' just found missing.
-        cmd.CommandText = "UPDATE materiali SET lambdaD=0, tipo=0, Tprog=0, fT=0"
+        ' These two UPDATEs set to 0 the fields that hold no value, and keep the others.
+        cmd.CommandText = "UPDATE materiali SET lambdaD=IFNULL(lambdaD,0), tipo=IFNULL(tipo,0), Tprog=IFNULL(Tprog,0), fT=IFNULL(fT,0)"
         Try
             cmd.ExecuteNonQuery()
         Catch ex As Exception
 
         End Try
 
-        cmd.CommandText = "UPDATE materiali SET W100=0, URrif=0, Wrif=0, fw=0, URprog=0"
+        cmd.CommandText = "UPDATE materiali SET W100=IFNULL(W100,0), URrif=IFNULL(URrif,0), Wrif=IFNULL(Wrif,0), fw=IFNULL(fw,0), URprog=IFNULL(URprog,0)"
         Try
             cmd.ExecuteNonQuery()
         Catch ex As Exception

@@ -81,6 +81,17 @@ Public Class IOTests
         mat.sd = {8}
         zenvozoIO.salvaMuVar(zenvozoIO.connUte, mat, 700)
         Assert.Equal(8, zenvozoIO.apriMateriale("", 700, zenvozoIO.connUte, , "Ditta")(0).SdVar(0.9))
+        ' A table without the moisture columns gets them and keeps the declared lambdas.
+        Dim cnn = zenvozoIO.connUte
+        For Each col In {"W100", "URrif", "Wrif", "fw", "URprog"}
+            Sql(cnn, "ALTER TABLE materiali DROP COLUMN " & col)
+        Next
+        Sql(cnn, "INSERT INTO materiali (ID, cat, lambdaD) VALUES (702, 'ISO', 0.05)")
+        mat.convLambda.urProg = 0.8
+        zenvozoIO.salvaMateriale(cnn, mat, 701)
+        Assert.Equal(0.034, CDbl(Valore(cnn, "SELECT lambdaD FROM materiali WHERE ID = 701")), 12)
+        Assert.Equal(0.05, CDbl(Valore(cnn, "SELECT lambdaD FROM materiali WHERE ID = 702")), 12)
+        Assert.Equal(0.8, CDbl(Valore(cnn, "SELECT URprog FROM materiali WHERE ID = 701")), 12)
     End Sub
 
     <Fact>
