@@ -471,10 +471,10 @@ Public Class clsCondSup
                         If clima.Te(i) > 20 Then
                             Ds = mDpMin
                         Else
-                            ' This interpolates linearly from DpMax at 0 °C down to DpMin at 20
-                            ' °C. With 100 and 810 and mTe = 10, Ds = 100 + 710 × 0.5 = 455 Pa.
-                            ' The branch is chosen on clima.Te, but the interpolation uses mTe.
-                            Ds = mDpMin + (mDpMax - mDpMin) * (20 - mTe(i)) / (20 - 0)
+                            ' This interpolates linearly on the outdoor temperature from DpMax at
+                            ' 0 °C down to DpMin at 20 °C. With 100 and 810 and Te = 10, Ds = 100
+                            ' + 710 × 0.5 = 455 Pa.
+                            Ds = mDpMin + (mDpMax - mDpMin) * (20 - clima.Te(i)) / (20 - 0)
                         End If
                     Else
                         Ds = mDpMax

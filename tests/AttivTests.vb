@@ -78,6 +78,10 @@ Public Class ProgettoTests
         prog.finestre.Add(New clsFinestra(prog.clima))
         prog.ponti.Add(New clsGiunto With {.lungh = 5, .psi = 0.1})
         Assert.Equal(DatiClima.TeZA(0), prog.pareti(0).condSup.Te(1) + 0, 9)
+        ' Towards a heated room the vapour excess still follows the outdoor temperature: class 3
+        ' adds 810 - 710·2/20 Pa in January, at 2 °C outside.
+        prog.pareti(0).condSup.bSupE = 0
+        Assert.Equal(prog.clima.press(1) + 810 - 710 * 2 / 20, prog.pareti(0).condSup.Pi(1), 9)
         Assert.Equal("", prog.anagr.email)
     End Sub
 End Class
