@@ -720,7 +720,7 @@ r:
                 cc.Im = Mp.Z22.Im
                 mChiEstEst = 86.4 * cc.modulo() / Mp.Z12.modulo / (8 * Atan(1))
                 mYieEst = 1 / Mp.Z12.modulo
-                mfEst = 1 / (Mp.Z12.modulo() * mU)
+                mfEst = 1 / (Mp.Z12.modulo() * mUest)
                 mPhiEst = 3 * Atan(Mp.Z12.Im / Mp.Z12.Re) / Atan(1)
                 If Mp.Z12.Re > 0 Then
                     mPhiEst = 12 + mPhiEst

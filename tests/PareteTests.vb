@@ -129,6 +129,8 @@ Public Class PareteTests
         Dim z = Z12({New Double() {0.25, 0.25, 800, 840}, New Double() {0.08, 0.035, 30, 1450}}, 0.13, 0.04)
         Assert.Equal(1 / z.Magnitude, par.Yie, 9)
         Assert.Equal(1 / z.Magnitude / par.U, par.f, 9)
+        ' The summer decrement factor is taken on the summer U.
+        Assert.Equal(par.YieEst / par.Uest, par.Fest, 9)
         Assert.Equal(12 / Math.PI * ((Complex.Negate(z).Phase + 2 * Math.PI) Mod (2 * Math.PI)), par.phi, 9)
         Assert.True(par.chiInt > 0 And par.chiEst > 0)
         ' A wall without U has no periodic results.
