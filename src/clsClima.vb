@@ -789,6 +789,7 @@ Public Class clsClima
                     mFfinD(RS("angolo")) = RS("F")
             End Select
         Loop
+        RS.Close()
 
 
     End Sub
@@ -1408,10 +1409,14 @@ Public Class clsClima
         ' included.
         If altSol > 0 Then
             ' Asin only returns -90° to 90°. The sign is then made to follow the hour angle, so
-            ' afternoon azimuths are positive, on the same side as positive gamma.
+            ' afternoon azimuths are positive, on the same side as positive gamma. With the sun
+            ' north of the east-west line, cos(azimuth) < 0, it lies beyond ±90°.
             azSol = Math.Asin(Math.Cos(decl) * Math.Sin(angOrario) / Math.Cos(altSol))
             If angOrario * azSol < 0 Then
                 azSol = -azSol
+            End If
+            If Math.Sin(altSol) * Math.Sin(latRad) < Math.Sin(decl) Then
+                azSol = Math.Sign(azSol) * Math.PI - azSol
             End If
 
             cosInc = Math.Sin(altSol) * Math.Cos(beta) + Math.Cos(altSol) * Math.Cos(azSol - gamma) * Math.Sin(beta)

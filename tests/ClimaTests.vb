@@ -72,6 +72,30 @@ Public Class ClimaTests
         Assert.Equal(24 * 15, oreApr, 6)
     End Sub
 
+    ''' <summary>
+    ''' Reaches the hourly irradiance on a tilted surface, which the climate keeps for its heirs.
+    ''' </summary>
+    Private Class ClimaOrario
+        Inherits clsClima
+        Public Sub New()
+            MyBase.New(zenvozoIO.conn)
+        End Sub
+        Public Function Orario(ByVal beta As Double, ByVal gamma As Double, ByVal giorno As Integer, ByVal ora As Integer) As Double
+            Return irradianza(100, 0, beta, gamma, giorno, ora)
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub SoleANordNelleMattineEstive()
+        Dim clima As New ClimaOrario
+        clima.indNorma = 0
+        clima.sigla = "ZA"
+        ' At 6 on 21 June the sun at 44.5° stands north of east: the north wall gets the beam
+        ' (rising to the horizontal value), the south wall only the ground's 0.2·0.5 of it.
+        Assert.Equal(100 + 10, clima.Orario(Math.PI / 2, Math.PI, 172, 6), 9)
+        Assert.Equal(10, clima.Orario(Math.PI / 2, 0, 172, 6), 9)
+    End Sub
+
     <Fact>
     Public Sub bRiscContaIGiorniDellAnno()
         Dim clima = ClimaZA()
