@@ -696,6 +696,8 @@ Public Class clsNodo
         ' grid before the cells are copied over it.
         nout.m = mM
         nout.n = mN
+        ' With a size still 0 there is no grid to copy.
+        If nout.mat Is Nothing Then Return nout
         ' The grid runs from 0 to m+4 by 0 to n+4, which is m+5 by n+5 cells. The five trailing
         ' rows and columns are kept apart from the m by n body.
         For i = 0 To mM + 4

@@ -115,5 +115,9 @@ Public Class NodoTests
         nodo.m = 1
         Assert.Equal("coda", nodo.mat(5, 9).descr)
         Assert.Equal(6, nodo.mat.GetLength(0))
+        ' A grid without columns yet has nothing to copy.
+        Dim vuoto As New clsNodo
+        vuoto.m = 2
+        Assert.Equal(2, vuoto.clone().m)
     End Sub
 End Class
