@@ -1013,7 +1013,7 @@ Public Class clsOmbre
             rs.Close()
 
         Catch
-
+            If rs IsNot Nothing Then rs.Close()
         End Try
     End Sub
     Public Sub calcFshGl(ByVal rid As Double, ByVal indOr As Integer, ByVal indMese As Integer)

@@ -129,7 +129,7 @@ Public NotInheritable Class zenvozoForm
     Public Sub posLblGrd(ByVal lbl As Label, ByVal grd As DataGridView, ByVal n As Integer)
         Dim j As Integer
         With grd
-            j = .Left + .RowHeadersWidth
+            j = .Left + If(.RowHeadersVisible, .RowHeadersWidth, 0)
             For i As Integer = 0 To n - 1
                 If .Columns(i).Visible Then
                     j = j + .Columns(i).Width

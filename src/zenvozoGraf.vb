@@ -81,7 +81,7 @@ Public NotInheritable Class zenvozoGraf
         End If
         With par.materiali
             ' With no layers, the picture stays cleared and no file is written.
-            If .Count = 0 Then Exit Sub
+            If .Count = 0 Then gr.Dispose() : bm.Dispose() : Exit Sub
             gr.FillRectangle(Brushes.White, 0, 0, L, H)
             gr.DrawRectangle(Pens.Black, bSx, bSopra, L - bSx - bDx, H - bSopra - bSotto)
             If orientazione > 0 Then
@@ -166,6 +166,7 @@ Public NotInheritable Class zenvozoGraf
         Dim bm As Bitmap = New Bitmap(200, 200)
         Dim gr As Graphics
         If Not pic.Image Is Nothing Then
+            bm.Dispose()
             bm = pic.Image
         End If
         If bm Is Nothing Then Exit Sub
@@ -175,7 +176,7 @@ Public NotInheritable Class zenvozoGraf
         Dim pxSx As Single = 10, pxDx As Single = 20, pxSopra As Single = 10, pxSotto As Single = 20
         Dim px As Single, py As Single, H1 As Single, L1 As Single
         With par.materiali
-            If .Count = 0 Then Exit Sub
+            If .Count = 0 Then gr.Dispose() : fnt.Dispose() : Exit Sub
             If par.orient > 0 Then
                 px = pxSx
                 py = pxSopra
@@ -210,5 +211,6 @@ Public NotInheritable Class zenvozoGraf
         gr.Flush()
         pic.Image = bm
         gr.Dispose()
+        fnt.Dispose()
     End Sub
 End Class

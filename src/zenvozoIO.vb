@@ -124,6 +124,7 @@ Public NotInheritable Class zenvozoIO
                 MessageBox.Show("apri conn 1 " & ex.Message)
             End Try
         End If
+        connUte.Close()
         connUte = New SQLiteConnection
         connUte.ConnectionString = "Data Source=" & percorsoDb & "\zenvozoU.db;Version=3;"
         ' Reset on every call so a previous local-copy session does not carry over.
@@ -1269,6 +1270,7 @@ Public NotInheritable Class zenvozoIO
             End Try
 
         End If
+        rec.Close()
     End Sub
 
     ''' <summary>
