@@ -40,14 +40,12 @@ Public Class clsScherm
         End Get
     End Property
     ''' <summary>
-    ''' tipoCalc is copied first so the following setters recompute in the right mode, and again
-    ''' after them, since the tipo setter turns 0 into 1. tau, rho and rid come last so the source
-    ''' values override the recomputed ones.
+    ''' tipoCalc is copied after tipo, whose setter turns 0 into 1. tau, rho and rid come last so
+    ''' the source values override the recomputed ones.
     ''' </summary>
     Public Function clone() As clsScherm
         Dim res As New clsScherm
         With res
-            .tipoCalc = Me.mTipoCalc
             .tipo = Me.mTipo
             .bTrasm = Me.mBtrasm
             .bEsterna = Me.mBesterna
