@@ -1,8 +1,4 @@
-Imports System.math
-Imports System.array
-Imports System.object
-
-Imports clsUtil=it.zenvozo.base.zenvozoUtil
+Imports System.Math
 
 ''' <summary>
 ''' Ground-contact heat loss of a floor, either on the ground or above a crawl space. Most setters

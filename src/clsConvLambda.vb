@@ -1,5 +1,4 @@
 Imports System.Data.SQLite
-Imports it.zenvozo.util
 
 ''' <summary>
 ''' Adjusts a declared conductivity lambdaD to design temperature and moisture. lambdaP holds

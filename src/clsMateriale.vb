@@ -1,5 +1,4 @@
 Imports System.Data.SQLite
-Imports it.zenvozo.util
 
 ''' <summary>
 ''' Material layer that keeps resistance, surface mass, mu·thickness and the periodic
