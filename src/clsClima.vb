@@ -2674,18 +2674,18 @@ Public Class clsClima
         F(24) = 0.82
 
         'declinazione solare media mensile (rad)
-        mDeltaSol(1) = -0.3647738136668149
-        mDeltaSol(2) = -0.22008601867648495
-        mDeltaSol(3) = -0.03560471674068432
-        mDeltaSol(4) = 0.16545721308906244
-        mDeltaSol(5) = 0.32585297134734137
-        mDeltaSol(6) = 0.40212385965949354
-        mDeltaSol(7) = 0.3726277953007894
-        mDeltaSol(8) = 0.2441715623540067
-        mDeltaSol(9) = 0.0582939970166106
-        mDeltaSol(10) = -0.1434660645139339
-        mDeltaSol(11) = -0.31485739705977706
-        mDeltaSol(12) = -0.3986332011555049
+        mDeltaSol(1) = -20.9 * Math.PI / 180
+        mDeltaSol(2) = -12.61 * Math.PI / 180
+        mDeltaSol(3) = -2.04 * Math.PI / 180
+        mDeltaSol(4) = 9.48 * Math.PI / 180
+        mDeltaSol(5) = 18.67 * Math.PI / 180
+        mDeltaSol(6) = 23.04 * Math.PI / 180
+        mDeltaSol(7) = 21.35 * Math.PI / 180
+        mDeltaSol(8) = 13.99 * Math.PI / 180
+        mDeltaSol(9) = 3.34 * Math.PI / 180
+        mDeltaSol(10) = -8.22 * Math.PI / 180
+        mDeltaSol(11) = -18.04 * Math.PI / 180
+        mDeltaSol(12) = -22.84 * Math.PI / 180
 
     End Sub
 

@@ -228,7 +228,7 @@ Public Class clsControTerra
         ' 2 and Upav 0.5 give dt = 0.3 + 4 = 4.3.
         If mUpav = 0 Then
             'soletta a terra
-            mDt = mSpess + mLambda * 0.21000000000000002
+            mDt = mSpess + mLambda * (0.17 + 0.04)
         Else
             mDt = mSpess + mLambda / mUpav
         End If

@@ -182,7 +182,7 @@ Public Class clsTerra
         ' A zero floor U is written back into pavimento itself, so it persists. It also keeps
         ' lambda / U below from dividing by zero.
         If pavimento.U = 0 Then
-            pavimento.U = 4.761904761904762
+            pavimento.U = 1 / (0.17 + 0.04)
         End If
         If mP = 0 Then
             mB = 0
