@@ -223,7 +223,7 @@ Public Class clsClima
 
         Dim comm As SQLiteCommand
         Dim RS As SQLiteDataReader
-        Dim irrRoma(8), irrMilano(8) As Double
+        Dim irrLatV(8), irrLatP(8) As Double
         Dim latP, latV, k As Integer
 
         ' The bands share their limits. An exact 40, 42 or 44 takes the lower band, and every
@@ -253,15 +253,14 @@ Public Class clsClima
         Do While RS.Read
             For k = 0 To 8
                 ' Columns 2 to 10 hold orientations 0 to 8 in the order of the indOrient list.
-                irrMilano(k) = RS(k + 2)
+                irrLatP(k) = RS(k + 2)
             Next
 
             RS.Read()
             For k = 0 To 8
-                irrRoma(k) = RS(k + 2)
-                ' irrMilano holds the latP row and irrRoma the latV row. Interpolated values below
-                ' zero are clamped to 0.
-                mIrrOra(RS("ora"), k) = zenvozoUtil.interp(mLat, latP, latV, irrMilano(k), irrRoma(k))
+                irrLatV(k) = RS(k + 2)
+                ' Interpolated values below zero are clamped to 0.
+                mIrrOra(RS("ora"), k) = zenvozoUtil.interp(mLat, latP, latV, irrLatP(k), irrLatV(k))
                 If mIrrOra(RS("ora"), k) < 0 Then
                     mIrrOra(RS("ora"), k) = 0
                 End If
@@ -568,7 +567,7 @@ Public Class clsClima
         Dim Tcar As Double      'temp limite
         Dim k As Integer
         Dim sommat As Double
-        Dim pippo As Double
+        Dim densita As Double
         Dim sigma(12) As Double        'dev std. di ogni d.d.p.
         Dim K0 As Double
 
@@ -590,20 +589,20 @@ Public Class clsClima
         ' mean of 5 °C with sigma 3 peaks at 0.133, and the density stays above 0.015 up to 6 °C
         ' away, so mBinMin = -1.
         mBinMin = mTe(1)
-        pippo = KbinMese(mBinMin, 1, sigma(1))
-        Do While pippo > K0
+        densita = KbinMese(mBinMin, 1, sigma(1))
+        Do While densita > K0
             mBinMin = mBinMin - 1
-            pippo = KbinMese(mBinMin, 1, sigma(1))
-            If pippo < K0 Then mBinMin = mBinMin + 1
+            densita = KbinMese(mBinMin, 1, sigma(1))
+            If densita < K0 Then mBinMin = mBinMin + 1
         Loop
 
         ' The same search, going up from the July mean, sets the highest bin.
         mBinMax = mTe(7)
-        pippo = KbinMese(mBinMax, 7, sigma(7))
-        Do While pippo > K0
+        densita = KbinMese(mBinMax, 7, sigma(7))
+        Do While densita > K0
             mBinMax = mBinMax + 1
-            pippo = KbinMese(mBinMax, 7, sigma(7))
-            If pippo < K0 Then mBinMax = mBinMax - 1
+            densita = KbinMese(mBinMax, 7, sigma(7))
+            If densita < K0 Then mBinMax = mBinMax - 1
         Loop
 
         ' ReDim without Preserve clears both matrices on every call. Column i - mBinMin holds the
@@ -615,14 +614,14 @@ Public Class clsClima
         For k = 1 To 12
             sommat = 0
             For i = mBinMin To mBinMax
-                pippo = KbinMese(i, k, sigma(k))
+                densita = KbinMese(i, k, sigma(k))
                 ' Bins whose density is not above K0 keep zero hours and are left out of sommat.
-                If pippo > K0 Then
-                    sommat = sommat + pippo
+                If densita > K0 Then
+                    sommat = sommat + densita
                     ' risc(k) is set by calcGG, so the heating days must be known before this
                     ' runs.
-                    mTbinH(k, i - mBinMin) = pippo * 24 * risc(k)
-                    mTbinW(k, i - mBinMin) = pippo * 24 * zenvozoUtil.giorniMese(k)
+                    mTbinH(k, i - mBinMin) = densita * 24 * risc(k)
+                    mTbinW(k, i - mBinMin) = densita * 24 * zenvozoUtil.giorniMese(k)
                 End If
             Next
 
@@ -656,7 +655,7 @@ Public Class clsClima
     ''' <remarks></remarks>
     Private Sub calcolaOmbre()
 
-        Dim findOr(12, 8, 4), findOrRoma(12, 8, 4) As Double
+        Dim fLatP(12, 8, 4), fLatV(12, 8, 4) As Double
         Dim comm As New SQLiteCommand
         Dim RS As SQLiteDataReader
         Dim latP, latV, j, k, m As Integer
@@ -687,7 +686,7 @@ Public Class clsClima
         Do While RS.Read
             For k = 1 To 8
                 ' Columns 4 to 11 are the eight orientations; Mese and angolo select the cell.
-                findOr(RS("Mese"), k, RS("angolo")) = RS(k + 3)
+                fLatP(RS("Mese"), k, RS("angolo")) = RS(k + 3)
             Next
         Loop
 
@@ -698,7 +697,7 @@ Public Class clsClima
 
         Do While RS.Read
             For k = 1 To 8
-                findOrRoma(RS("Mese"), k, RS("angolo")) = RS(k + 3)
+                fLatV(RS("Mese"), k, RS("angolo")) = RS(k + 3)
             Next
         Loop
 
@@ -708,7 +707,7 @@ Public Class clsClima
             For k = 1 To 8
                 ' Fhor has five angle steps (0–4), while Fov and Ffin have four.
                 For m = 0 To 4
-                    mFhor(j, k, m) = zenvozoUtil.interp(mLat, latP, latV, findOr(j, k, m), findOrRoma(j, k, m))
+                    mFhor(j, k, m) = zenvozoUtil.interp(mLat, latP, latV, fLatP(j, k, m), fLatV(j, k, m))
                 Next
             Next
         Next
@@ -718,7 +717,7 @@ Public Class clsClima
 
         Do While RS.Read
             For k = 1 To 8
-                findOr(RS("Mese"), k, RS("angolo")) = RS(k + 3)
+                fLatP(RS("Mese"), k, RS("angolo")) = RS(k + 3)
             Next
         Loop
 
@@ -729,7 +728,7 @@ Public Class clsClima
 
         Do While RS.Read
             For k = 1 To 8
-                findOrRoma(RS("Mese"), k, RS("angolo")) = RS(k + 3)
+                fLatV(RS("Mese"), k, RS("angolo")) = RS(k + 3)
             Next
         Loop
 
@@ -738,7 +737,7 @@ Public Class clsClima
         For j = 1 To 12
             For k = 1 To 8
                 For m = 0 To 3
-                    mFov(j, k, m) = zenvozoUtil.interp(mLat, latP, latV, findOr(j, k, m), findOrRoma(j, k, m))
+                    mFov(j, k, m) = zenvozoUtil.interp(mLat, latP, latV, fLatP(j, k, m), fLatV(j, k, m))
                 Next
             Next
 
@@ -750,7 +749,7 @@ Public Class clsClima
 
         Do While RS.Read
             For k = 1 To 8
-                findOr(RS("Mese"), k, RS("angolo")) = RS(k + 3)
+                fLatP(RS("Mese"), k, RS("angolo")) = RS(k + 3)
             Next
         Loop
 
@@ -761,7 +760,7 @@ Public Class clsClima
 
         Do While RS.Read
             For k = 1 To 8
-                findOrRoma(RS("Mese"), k, RS("angolo")) = RS(k + 3)
+                fLatV(RS("Mese"), k, RS("angolo")) = RS(k + 3)
             Next
         Loop
 
@@ -770,7 +769,7 @@ Public Class clsClima
         For j = 1 To 12
             For k = 1 To 8
                 For m = 0 To 3
-                    mFfin(j, k, m) = zenvozoUtil.interp(mLat, latP, latV, findOr(j, k, m), findOrRoma(j, k, m))
+                    mFfin(j, k, m) = zenvozoUtil.interp(mLat, latP, latV, fLatP(j, k, m), fLatV(j, k, m))
                 Next
             Next
         Next
