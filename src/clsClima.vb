@@ -328,15 +328,14 @@ Public Class clsClima
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub calcMedie()
-        Dim i, inddd As Integer
+        Dim i As Integer
 
         Dim tempM, pressSat As Double
 
-        Dim teMedio, pressMedio, vventMedio, radDirMedio, radDiffMedio, irrTotMax As Double
+        Dim vventMedio, radDirMedio, radDiffMedio, irrTotMax As Double
 
 
         Dim j, k, l As Integer
-        Dim teRifM As Double
 
         'inizializzo a zero la velocita media annuale del vento
         mVventM = 0
@@ -354,8 +353,6 @@ Public Class clsClima
             '--------------------------------------------------------------
 
             For k = 1 To zenvozoUtil.giorniMese(j)
-
-                inddd = inddd + 1
 
                 For l = 1 To 24
 

@@ -224,10 +224,9 @@ Public Class clsConvLambda
                                Optional ByVal tipoCalc As Byte = 0,
                                Optional ByVal ft1 As Double = 0,
                                Optional ByVal ft2 As Double = 0) As Double
-        Dim retVal As Double
         Dim mTref As Double
         Dim mLamdaRef As Double
-        Dim smTprogg As Double
+        Dim lambdaT As Double
 
         mTref = 10
         ' Type 13 keeps its two slopes whichever setter recomputes it.
@@ -238,20 +237,17 @@ Public Class clsConvLambda
             ' then ft2 above.
             If (Tp > 20) Then
                 mLamdaRef = mLambdaD * Math.Exp(ft1 * (20 - mTref))
-                smTprogg = mLamdaRef * Math.Exp(ft2 * (Tp - 20))
+                lambdaT = mLamdaRef * Math.Exp(ft2 * (Tp - 20))
             Else
-                smTprogg = mLambdaD * Math.Exp(ft1 * (Tp - mTref))
+                lambdaT = mLambdaD * Math.Exp(ft1 * (Tp - mTref))
             End If
         Else
-            smTprogg = mLambdaD * Math.Exp(mFt * (Tp - mTref))
+            lambdaT = mLambdaD * Math.Exp(mFt * (Tp - mTref))
         End If
 
         Dim wProg As Double = w(URp, b())
         Dim wref As Double = w(0.5, b())
-        smTprogg = smTprogg * Math.Exp(mFw * (wProg - wref))
-        retVal = smTprogg
-
-        Return retVal
+        Return lambdaT * Math.Exp(mFw * (wProg - wref))
 
     End Function
 

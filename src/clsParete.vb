@@ -201,7 +201,6 @@ Public Class clsParete
     Public Sub calcTot()
         Dim mat As clsMateriale
         Dim RsiInt, RseInt As Double
-        Dim RsiEst, RseEst As Double
         RsiInt = mRse
         RseInt = mRseEst
         mRes = mRse + mRsi

@@ -105,7 +105,7 @@ Public Class clsTerra
         End Get
         Set(ByVal value As Double)
             mP = value
-            calcHv()
+            calcHV()
         End Set
     End Property
     Property h As Double

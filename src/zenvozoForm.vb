@@ -12,28 +12,27 @@ Public NotInheritable Class zenvozoForm
     ''' unstyled. Only the container types listed below are descended into.
     ''' </summary>
     Private Shared Sub colControlli(ByRef controlli As Control.ControlCollection, ByVal frmCol As clsSistCol)
-        Dim sCol As clsSistCol = frmCol
         For Each ctl As Control In controlli
             If ctl.GetType.Name = "Button" Then
-                CType(ctl, Button).BackColor = sCol.colDett
-                CType(ctl, Button).ForeColor = sCol.colDettTesti
+                ctl.BackColor = frmCol.colDett
+                ctl.ForeColor = frmCol.colDettTesti
             End If
             If ctl.GetType.Name = "DataGridView" Then
                 With CType(ctl, DataGridView)
                     ' Without this, the header colours set below are ignored while visual styles
                     ' are on.
                     .EnableHeadersVisualStyles = False
-                    .BackgroundColor = sCol.colSfondo
-                    .ColumnHeadersDefaultCellStyle.BackColor = sCol.colDett
-                    .RowHeadersDefaultCellStyle.BackColor = sCol.colDett
-                    .ColumnHeadersDefaultCellStyle.ForeColor = sCol.colDettTesti
-                    .RowHeadersDefaultCellStyle.ForeColor = sCol.colDettTesti
-                    CType(ctl, DataGridView).DefaultCellStyle.BackColor = SystemColors.Window
-                    CType(ctl, DataGridView).DefaultCellStyle.ForeColor = SystemColors.ControlText
-                    .DefaultCellStyle.SelectionBackColor = sCol.colSel
-                    .DefaultCellStyle.SelectionForeColor = sCol.colSelTesti
-                    .RowHeadersDefaultCellStyle.SelectionBackColor = sCol.colSel
-                    .RowHeadersDefaultCellStyle.SelectionForeColor = sCol.colSelTesti
+                    .BackgroundColor = frmCol.colSfondo
+                    .ColumnHeadersDefaultCellStyle.BackColor = frmCol.colDett
+                    .RowHeadersDefaultCellStyle.BackColor = frmCol.colDett
+                    .ColumnHeadersDefaultCellStyle.ForeColor = frmCol.colDettTesti
+                    .RowHeadersDefaultCellStyle.ForeColor = frmCol.colDettTesti
+                    .DefaultCellStyle.BackColor = SystemColors.Window
+                    .DefaultCellStyle.ForeColor = SystemColors.ControlText
+                    .DefaultCellStyle.SelectionBackColor = frmCol.colSel
+                    .DefaultCellStyle.SelectionForeColor = frmCol.colSelTesti
+                    .RowHeadersDefaultCellStyle.SelectionBackColor = frmCol.colSel
+                    .RowHeadersDefaultCellStyle.SelectionForeColor = frmCol.colSelTesti
                     ' Editable columns are tinted light yellow only when the whole grid is
                     ' editable.
                     If Not .ReadOnly Then
@@ -47,26 +46,25 @@ Public NotInheritable Class zenvozoForm
             End If
             If ctl.GetType.Name = "Label" Then
                 If CType(ctl, Label).BorderStyle = BorderStyle.None Then
-                    CType(ctl, Label).BackColor = Color.Transparent
-                    CType(ctl, Label).ForeColor = sCol.colTesti
+                    ctl.BackColor = Color.Transparent
+                    ctl.ForeColor = frmCol.colTesti
                 Else
-                    CType(ctl, Label).BackColor = sCol.colDett
-                    CType(ctl, Label).ForeColor = sCol.colDettTesti
+                    ctl.BackColor = frmCol.colDett
+                    ctl.ForeColor = frmCol.colDettTesti
                 End If
             End If
             If ctl.GetType.Name = "RadioButton" Or ctl.GetType.Name = "CheckBox" Then
-                ctl.BackColor = sCol.colSfondo
-                ctl.ForeColor = sCol.colTesti
+                ctl.BackColor = frmCol.colSfondo
+                ctl.ForeColor = frmCol.colTesti
             End If
             If ctl.GetType.Name = "GroupBox" Or ctl.GetType.Name = "Panel" Or ctl.GetType.Name = "TabControl" Or ctl.GetType.Name = "TabPage" Or ctl.GetType.Name = "TableLayoutPanel" Then
-                ctl.BackColor = sCol.colSfondo
-                ctl.ForeColor = sCol.colTesti
+                ctl.BackColor = frmCol.colSfondo
+                ctl.ForeColor = frmCol.colTesti
                 If ctl.Controls.Count > 0 Then
                     colControlli(ctl.Controls, frmCol)
                 End If
             End If
         Next
-        sCol = Nothing
     End Sub
     ''' <summary>
     ''' Keeps only digits, plus '.' and ',' unless bInt = 1, so a minus sign is always stripped and
