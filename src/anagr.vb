@@ -538,14 +538,10 @@ Public Class clsCondSup
                 For i = 1 To 12
                     mPe(i) = mPi(i)
                 Next
-
-                Exit Select
             Case 1
                 For i = 1 To 12
                     mPe(i) = clima.press(i)
                 Next
-
-                Exit Select
             Case 2
 
                 For i = 1 To 12

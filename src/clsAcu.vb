@@ -397,7 +397,7 @@ Public Class clsAcu
             End If
             Select Case mTipoMass
                 Case 2 'pavimenti galleggianti
-                    mDeltaLw = -3 + 40 * Math.Log10(500 / fr)
+                    mDeltaLw = -3 + 40 * Math.Log10(frec0 / fr)
                 ' This case uses log10 of mass and of rigDin directly, not fr. Here fr only guards
                 ' against zero stiffness.
                 Case 10 'nuova formula pavimenti gallegianti
@@ -407,9 +407,9 @@ Public Class clsAcu
                     Dim k4 As Double = 34.92774956
                     Dim kws As Double = k1 + Math.Log10(mMassaSup) * k2
                     Dim knst As Double = k3 + Math.Log10(mMassaSup) * k4
-                    mDeltaLw = knst + kws * +Math.Log10(mRigDin)
+                    mDeltaLw = knst + kws * Math.Log10(mRigDin)
                 Case Else
-                    mDeltaLw = 3 + 30 * Math.Log10(500 / fr)
+                    mDeltaLw = 3 + 30 * Math.Log10(frec0 / fr)
             End Select
         End If
     End Sub

@@ -93,7 +93,7 @@ Public Class clsTrasp
 
         Dim beta(2) As Double
         Dim T As Double, tolleranza As Double, D1 As Double, D2 As Double
-        Dim Gr As Double, Pr As Double, Nu As Double, H As Double, h1(3) As Double, condac(2) As Double, conv(2) As Double
+        Dim Gr As Double, Pr As Double, Nu As Double, H As Double, condac(2) As Double, conv(2) As Double
         Dim deltaT As Double
         Dim i As Integer
         Dim R As Double
